@@ -6,9 +6,9 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports Foxtable.Web
 
-Public Module UserCode
+Partial Public Module UserCode
 
-    Public Sub DataColChanged(ByVal e As Foxtable.DataColEventArgs)
+    Public Sub DataColChanged_机构更新(ByVal e As Foxtable.DataColEventArgs)
         If e.DataCol.Name = "贷款余额" Or e.DataCol.Name = "不良贷款" Then
             ' Ratio times 10000, plus 0.5, floored, then over 100 gives a percent rounded half up:
             ' 0.12345 becomes 12.35.

@@ -1,7 +1,7 @@
 Option Compare Text
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
 
     '自动打开主窗口
     Sub AfterOpenProject()

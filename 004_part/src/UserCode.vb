@@ -1,7 +1,7 @@
 Option Compare Text
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
     Public Sub SelectTab_6fd43938(ByVal e As Foxtable.RibbonTabEventArgs)
         Forms!主窗口.Open()
         MainTable = Tables!数据

@@ -4,9 +4,9 @@ Imports System
 Imports System.Data
 Imports System.Windows.Forms
 
-Public Module UserCode
+Partial Public Module UserCode
 
-    Public Sub DataColChanged(ByVal e As Foxtable.DataColEventArgs)
+    Public Sub DataColChanged_数据(ByVal e As Foxtable.DataColEventArgs)
         If e.DataCol.Name = "编号" Then
             If e.DataRow.IsNull("编号") Then
                 e.DataRow("照片") = Nothing
@@ -46,7 +46,7 @@ Public Module UserCode
 
     End Sub
 
-    Public Sub DataRowAdding(ByVal e As Foxtable.DataRowEventArgs)
+    Public Sub DataRowAdding_数据(ByVal e As Foxtable.DataRowEventArgs)
         ' Rows added by a manager import skip all the pre-filling below.
         If Vars("daorushibie") = "ggdr" Then  '如果是高管倒入,就不再执行以下代码.
             Exit Sub
@@ -140,7 +140,7 @@ Public Module UserCode
 
     End Sub
 
-    Public Sub DataRowAdded(ByVal e As Foxtable.DataRowEventArgs)
+    Public Sub DataRowAdded_数据(ByVal e As Foxtable.DataRowEventArgs)
         e.DataTable.Save()
     End Sub
 

@@ -2,8 +2,8 @@ Option Compare Text
 Imports System.Windows.Forms
 Imports Foxtable
 
-Public Module UserCode
-    Sub DataColChanged(ByVal e As DataColEventArgs)
+Partial Public Module UserCode
+    Sub DataColChanged_机构(ByVal e As DataColEventArgs)
         If e.DataCol.Name = "安保条件" Then
             If e.DataRow.IsNull("安保条件") Then
                 e.DataRow("安保结论") = Nothing
@@ -55,7 +55,7 @@ Public Module UserCode
 
     End Sub
 
-    Sub DataRowAdding(ByVal e As DataRowEventArgs)
+    Sub DataRowAdding_机构(ByVal e As DataRowEventArgs)
         ' While this import flag is set, new rows get no defaults and no number.
         If Vars("daorushibie") = "ggdr" Then
             Return
@@ -123,7 +123,7 @@ Public Module UserCode
 
     End Sub
 
-    Sub DataRowAdded(ByVal e As DataRowEventArgs)
+    Sub DataRowAdded_机构(ByVal e As DataRowEventArgs)
         e.DataTable.Save()
     End Sub
 

@@ -9,7 +9,7 @@ Imports Foxtable.Entities
 Imports Foxtable.Util
 Imports Microsoft.VisualBasic
 
-Public Module UserCode
+Partial Public Module UserCode
 
     'DataColChanged事件用于控制数据列的值发生变化后执行的行为    
     'DataColChangedEventArgs变量说明：

@@ -1,0 +1,174 @@
+' Stand-in for the host program's project forms (Foxtable.Form, Foxtable.WinForm): each form of
+' Project.xml is a plain Windows Forms window with the grid of its table and its named controls, whose
+' events raise the project's handlers.
+Imports System.Xml.Linq
+Imports WF = System.Windows.Forms
+
+Namespace Foxtable
+
+    Public Class FormCollection
+        Friend ReadOnly Items As New Dictionary(Of String, Form)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>The project's form of that name, built on first use, open or not.</summary>
+        Default Public ReadOnly Property Item(name As String) As Form
+            Get
+                If Not Items.ContainsKey(name) Then
+                    Dim def = Host.Doc.Root.Elements("Form").FirstOrDefault(Function(f) String.Equals(f.@Name, name, StringComparison.OrdinalIgnoreCase))
+                    If def Is Nothing Then Throw New KeyNotFoundException("没有窗口: " & name)
+                    Items(name) = New Form(def)
+                End If
+                Return Items(name)
+            End Get
+        End Property
+    End Class
+
+    Public Class Form
+        Friend ReadOnly Def As XElement
+        Friend ReadOnly Window As New WF.Form With {.Width = 900, .Height = 600}
+        Friend ReadOnly Table As Table
+        Private ReadOnly Named As New Dictionary(Of String, WF.Control)(StringComparer.OrdinalIgnoreCase)
+
+        Friend Sub New(def As XElement)
+            Me.Def = def
+            Window.Text = def.@Name
+            Window.Name = def.@Name
+            Dim panel As New WF.FlowLayoutPanel With {.Dock = WF.DockStyle.Fill, .AutoScroll = True}
+            Window.Controls.Add(panel)
+            If def.@Table IsNot Nothing Then
+                Table = GlobalProperties.Tables(def.@Table)
+                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .DataSource = Table.Source})
+            End If
+            For Each c In def.Elements()
+                Dim ctl As WF.Control
+                Select Case c.Name.LocalName
+                    Case "TextBox" : ctl = New WinForm.TextBox
+                    Case "ComboBox" : ctl = New WinForm.ComboBox With {.RowsOf = c.@Rows, .Shows = c.@Shows, .ComboList = c.@List}
+                    Case Else : ctl = New WF.Button With {.Text = If(c.@Text, c.@Name), .AutoSize = True}
+                End Select
+                ctl.Name = c.@Name
+                If Not TypeOf ctl Is WF.Button Then panel.Controls.Add(New WF.Label With {.Text = c.@Name, .AutoSize = True})
+                panel.Controls.Add(ctl)
+                Named(ctl.Name) = ctl
+                Dim click = c.@Click, enter = c.@Enter, validating = c.@Validating, changed = c.@SelectedIndexChanged
+                If click IsNot Nothing Then AddHandler ctl.Click, Sub() Host.Raise(click, New ControlEventArgs(Me, ctl))
+                If enter IsNot Nothing Then AddHandler ctl.Enter, Sub() Host.Raise(enter, New ControlEventArgs(Me, ctl))
+                If changed IsNot Nothing Then AddHandler CType(ctl, WF.ComboBox).SelectedIndexChanged, Sub() Host.Raise(changed, New ControlEventArgs(Me, ctl))
+                If validating IsNot Nothing Then
+                    AddHandler ctl.Validating, Sub(s, e)
+                                                   Dim args As New ControlEventArgs(Me, ctl)
+                                                   Host.Raise(validating, args)
+                                                   e.Cancel = args.Cancel
+                                               End Sub
+                End If
+            Next
+            AddHandler Window.Activated, Sub() If Table IsNot Nothing Then GlobalProperties.CurrentTable = Table
+            AddHandler Window.FormClosing, Sub(s, e)
+                                               If e.CloseReason <> WF.CloseReason.UserClosing Then Return
+                                               e.Cancel = True
+                                               Close()
+                                           End Sub
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return Def.@Name
+            End Get
+        End Property
+
+        ''' <summary>The control of that name, whatever the case of its letters.</summary>
+        Public ReadOnly Property Controls(name As String) As Object
+            Get
+                Return Named(name)
+            End Get
+        End Property
+
+        ''' <summary>Shows the form, at (x, y) when given (kept on the screen), then raises AfterLoad.</summary>
+        Public Sub Open(Optional x As Integer = -1, Optional y As Integer = -1)
+            If Table IsNot Nothing Then GlobalProperties.CurrentTable = Table
+            If Window.Visible Then
+                Window.Activate()
+                Return
+            End If
+            If x >= 0 AndAlso y >= 0 Then
+                Dim screen = WF.Screen.PrimaryScreen.WorkingArea
+                Window.StartPosition = WF.FormStartPosition.Manual
+                Window.Location = New Drawing.Point(Math.Min(x, screen.Right - Window.Width), Math.Min(y, screen.Bottom - Window.Height))
+            End If
+            For Each combo In Named.Values.OfType(Of WinForm.ComboBox)()
+                combo.LoadRows()
+            Next
+            Window.Show()
+            Host.Raise(Def.@AfterLoad, New FormEventArgs(Me))
+        End Sub
+
+        ''' <summary>Hides the form, keeping its controls, then raises AfterClose.</summary>
+        Public Sub Close()
+            If Not Window.Visible Then Return
+            Window.Hide()
+            Host.Raise(Def.@AfterClose, New FormEventArgs(Me))
+        End Sub
+    End Class
+
+    Namespace WinForm
+
+        Public Class TextBox
+            Inherits WF.TextBox
+
+            ''' <summary>The text, or Nothing when the box is empty.</summary>
+            Public Property Value As Object
+                Get
+                    Return If(Text = "", Nothing, Text)
+                End Get
+                Set(value As Object)
+                    Text = If(value Is Nothing, "", CStr(value))
+                End Set
+            End Property
+        End Class
+
+        Public Class ComboBox
+            Inherits WF.ComboBox
+            Friend RowsOf As String
+            Friend Shows As String
+            Private Rows As New List(Of DataRow)
+
+            Public Property Value As Object
+                Get
+                    Return If(Text = "", Nothing, Text)
+                End Get
+                Set(value As Object)
+                    Text = If(value Is Nothing, "", CStr(value))
+                End Set
+            End Property
+
+            ''' <summary>The list, its items separated by "|".</summary>
+            Public Property ComboList As String
+                Get
+                    Return String.Join("|", Items.Cast(Of Object))
+                End Get
+                Set(value As String)
+                    Dim keep = Text
+                    Items.Clear()
+                    If value <> "" Then Items.AddRange(value.Split("|"c))
+                    Text = keep
+                End Set
+            End Property
+
+            ''' <summary>The chosen row of the table the list shows, or Nothing.</summary>
+            Public Shadows ReadOnly Property SelectedItem As Object
+                Get
+                    If SelectedIndex < 0 OrElse SelectedIndex >= Rows.Count Then Return Nothing
+                    Return Rows(SelectedIndex)
+                End Get
+            End Property
+
+            Friend Sub LoadRows()
+                If RowsOf Is Nothing Then Return
+                Rows = GlobalProperties.DataTables(RowsOf).DataRows.ToList()
+                Items.Clear()
+                Items.AddRange(Rows.Select(Function(r) CStr(If(r(Shows), ""))).ToArray())
+            End Sub
+        End Class
+
+    End Namespace
+
+End Namespace
