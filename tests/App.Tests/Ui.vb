@@ -155,6 +155,27 @@ Public Module Ui
         Return CType(parent.Controls.Find(name, True).OfType(Of T).First(), T)
     End Function
 
+    ''' <summary>The binding source behind the grid of the main window, or of the open project form.</summary>
+    Public Function GridOf(Optional form As String = Nothing) As BindingSource
+        Dim owner As Control = If(form Is Nothing, Window, Application.OpenForms(form))
+        Return CType(owner.Controls.OfType(Of DataGridView).First().DataSource, BindingSource)
+    End Function
+
+    ''' <summary>Adds a row in the grid, then types the values (column, value, column, value...) into it.</summary>
+    Public Sub AddRow(grid As BindingSource, ParamArray values() As Object)
+        grid.AddNew()
+        TypeIn(grid, values)
+    End Sub
+
+    ''' <summary>Types the values (column, value, ...) into the grid's current row.</summary>
+    Public Sub TypeIn(grid As BindingSource, ParamArray values() As Object)
+        Dim row = CType(grid.Current, DataRowView)
+        For i = 0 To values.Length - 1 Step 2
+            row(CStr(values(i))) = If(values(i + 1), DBNull.Value)
+        Next
+        grid.EndEdit()
+    End Sub
+
     ''' <summary>Clicks the button of that name on the project form, as a user does.</summary>
     Public Sub Click(form As String, button As String)
         CType(Foxtable.Forms(form).Controls(button), Button).PerformClick()
