@@ -1,4 +1,4 @@
-' Stand-in for the host program's database exchange (Exporter, Merger) and document opening (Process).
+' Stand-in for the host program's database exchange (Exporter, Merger).
 ' With no Access engine here, a database file is a DataSet written as XML at the given path.
 Imports System.IO
 Imports SD = System.Data
@@ -41,15 +41,6 @@ Namespace Foxtable
             Dim target = GlobalProperties.DataTables(DataTableName)
             target.Append(db.Tables(SourceTableName).Rows.Cast(Of SD.DataRow))
             target.View.Position = target.View.Rows.Count - 1
-        End Sub
-    End Class
-
-    Public Class Process
-        Public Property File As String
-
-        ''' <summary>Hands the file to the desktop's opener without waiting.</summary>
-        Public Sub Start()
-            Diagnostics.Process.Start(New ProcessStartInfo("xdg-open", """" & Host.LocalPath(File) & """") With {.UseShellExecute = False})
         End Sub
     End Class
 
