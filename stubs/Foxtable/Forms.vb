@@ -36,7 +36,8 @@ Namespace Foxtable
             Window.Controls.Add(panel)
             If def.@Table IsNot Nothing Then
                 Table = GlobalProperties.Tables(def.@Table)
-                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .DataSource = Table.Source})
+                ' No blank add-row line, as on the main window's grid.
+                Window.Controls.Add(New WF.DataGridView With {.AllowUserToAddRows = False, .Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .DataSource = Table.Source})
             End If
             For Each c In def.Elements()
                 Dim ctl As WF.Control
