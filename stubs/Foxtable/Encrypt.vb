@@ -1,6 +1,5 @@
 ' Stand-in for the host program's EncryptFunction module: MD5 text digests, the CRC-32 of a file and
 ' a symmetric file cipher keyed by a key string.
-Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Text
 Imports ICSharpCode.SharpZipLib.Checksum
@@ -23,30 +22,25 @@ Namespace Foxtable
             Return crc.Value.ToString()
         End Function
 
-        ''' <summary>Writes src encrypted with the key to dst: AES, a key derived from the key string, the IV first.</summary>
+        ''' <summary>Writes src encrypted with the key to dst: the IV, the AES cipher text under a key
+        ''' derived from the key string, then an HMAC of both keyed by the key string.</summary>
         Public Sub EncryptFile(src As String, dst As String, key As String)
-            Using aes = Cipher(key)
-                aes.GenerateIV()
-                Using output = IO.File.Create(Host.LocalPath(dst))
-                    output.Write(aes.IV, 0, aes.IV.Length)
-                    Using crypto As New CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write)
-                        crypto.Write(IO.File.ReadAllBytes(Host.LocalPath(src)), 0, CInt(New FileInfo(Host.LocalPath(src)).Length))
-                    End Using
-                End Using
+            Dim plain = IO.File.ReadAllBytes(Host.LocalPath(src))
+            Using aes = Cipher(key), encryptor = aes.CreateEncryptor()
+                Dim body = aes.IV.Concat(encryptor.TransformFinalBlock(plain, 0, plain.Length)).ToArray()
+                IO.File.WriteAllBytes(Host.LocalPath(dst), body.Concat(Mac(key, body)).ToArray())
             End Using
         End Sub
 
-        ''' <summary>Writes src, encrypted by EncryptFile with the same key, decrypted to dst; another key fails.</summary>
+        ''' <summary>Writes src, made by EncryptFile, decrypted to dst; with another key it throws and writes nothing.</summary>
         Public Sub DecryptFile(src As String, dst As String, key As String)
             Dim data = IO.File.ReadAllBytes(Host.LocalPath(src))
-            Using aes = Cipher(key)
-                aes.IV = data.Take(16).ToArray()
-                Using plain As New MemoryStream()
-                    Using crypto As New CryptoStream(plain, aes.CreateDecryptor(), CryptoStreamMode.Write)
-                        crypto.Write(data, 16, data.Length - 16)
-                    End Using
-                    IO.File.WriteAllBytes(Host.LocalPath(dst), plain.ToArray())
-                End Using
+            Dim body = data.Take(Math.Max(data.Length - 32, 0)).ToArray()
+            If body.Length < 32 OrElse Not Mac(key, body).SequenceEqual(data.Skip(body.Length)) Then
+                Throw New CryptographicException("The file was not encrypted with this key.")
+            End If
+            Using aes = Cipher(key), decryptor = aes.CreateDecryptor(aes.Key, body.Take(16).ToArray())
+                IO.File.WriteAllBytes(Host.LocalPath(dst), decryptor.TransformFinalBlock(body, 16, body.Length - 16))
             End Using
         End Sub
 
@@ -56,6 +50,12 @@ Namespace Foxtable
                 aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(key))
             End Using
             Return aes
+        End Function
+
+        Private Function Mac(key As String, data As Byte()) As Byte()
+            Using hmac As New HMACSHA256(Encoding.UTF8.GetBytes(key))
+                Return hmac.ComputeHash(data)
+            End Using
         End Function
 
     End Module
