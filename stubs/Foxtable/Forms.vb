@@ -36,12 +36,15 @@ Namespace Foxtable
             Window.Controls.Add(panel)
             If def.@Table IsNot Nothing Then
                 Table = GlobalProperties.Tables(def.@Table)
-                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .DataSource = Table.Source})
+                ' Rows are added through the forms' own buttons: Mono's grid fails when a row is added
+                ' to a source that two grids show.
+                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .TabIndex = 0, .AllowUserToAddRows = False, .DataSource = Table.Source})
+                panel.TabIndex = 1
             End If
             For Each c In def.Elements()
                 Dim ctl As WF.Control
                 Select Case c.Name.LocalName
-                    Case "TextBox" : ctl = New WinForm.TextBox
+                    Case "TextBox" : ctl = If(c.@Multiline = "true", New WinForm.TextBox With {.Multiline = True, .Width = 300, .Height = 160}, New WinForm.TextBox)
                     Case "ComboBox" : ctl = New WinForm.ComboBox With {.RowsOf = c.@Rows, .Shows = c.@Shows, .ComboList = c.@List}
                     Case Else : ctl = New WF.Button With {.Text = If(c.@Text, c.@Name), .AutoSize = True}
                 End Select
@@ -82,7 +85,7 @@ Namespace Foxtable
             End Get
         End Property
 
-        ''' <summary>Shows the form, at (x, y) when given (kept on the screen), then raises AfterLoad.</summary>
+        ''' <summary>Shows the form afresh (its boxes empty), at (x, y) when given (kept on the screen), then raises AfterLoad.</summary>
         Public Sub Open(Optional x As Integer = -1, Optional y As Integer = -1)
             If Table IsNot Nothing Then GlobalProperties.CurrentTable = Table
             If Window.Visible Then
@@ -94,6 +97,9 @@ Namespace Foxtable
                 Window.StartPosition = WF.FormStartPosition.Manual
                 Window.Location = New Drawing.Point(Math.Min(x, screen.Right - Window.Width), Math.Min(y, screen.Bottom - Window.Height))
             End If
+            For Each box In Named.Values.Where(Function(c) Not TypeOf c Is WF.Button)
+                box.Text = ""
+            Next
             For Each combo In Named.Values.OfType(Of WinForm.ComboBox)()
                 combo.LoadRows()
             Next

@@ -158,7 +158,8 @@ Namespace Foxtable
         Inherits WF.Form
         Friend ReadOnly Ribbon As New WF.TabControl With {.Dock = WF.DockStyle.Top, .Height = 120}
         Friend ReadOnly Caption As New WF.Label With {.Dock = WF.DockStyle.Top}
-        Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill}
+        ' No new-row line: Mono's grid fails when a row is added to a source that two grids show.
+        Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill, .AllowUserToAddRows = False}
         Friend ReadOnly Messages As WF.ToolStripStatusLabel() = {New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel}
         Friend ReadOnly Timers As New List(Of WF.Timer)
 
