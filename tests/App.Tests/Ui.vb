@@ -163,7 +163,7 @@ Public Module Ui
 
     ''' <summary>Adds a row in the grid, then types the values (column, value, column, value...) into it.</summary>
     Public Sub AddRow(grid As BindingSource, ParamArray values() As Object)
-        grid.AddNew()
+        grid.Position = grid.IndexOf(grid.AddNew())
         TypeIn(grid, values)
     End Sub
 
