@@ -50,7 +50,7 @@ Public Class ManagerFormTests
             End Sub)
     End Sub
 
-    ''' <summary>Every ribbon button that opens a form, as tab/group/item=form; each role clicks those it may use.</summary>
+    ''' <summary>Every ribbon button that opens a form, as tab/group/item=form; each role clicks those it may use. xt and 业务台帐 close by their own buttons.</summary>
     <Fact>
     Public Sub RibbonButtonsOpenTheirForms()
         Dim items = ("高管业务/核准制/准入申请=核准制数据 高管业务/核准制/材料初审=初审 高管业务/核准制/许可受理=受理 高管业务/核准制/许可审批=受理 " &
@@ -69,7 +69,11 @@ Public Class ManagerFormTests
                         If Not Foxtable.GlobalProperties.RibbonTabs(p(0)).Groups(p(1)).Items(p(2)).Enabled Then Continue For
                         Ribbon(p(0), p(1), p(2))
                         Assert.True(Shown(p(3)), item)
-                        CloseForm(p(3))
+                        Select Case p(3)
+                            Case "xt" : Click("xt", "关闭")
+                            Case "业务台帐" : Click("业务台帐", "返回")
+                            Case Else : CloseForm(p(3))
+                        End Select
                         Assert.False(Shown(p(3)), item)
                         opened.Add(item)
                     Next
