@@ -158,7 +158,7 @@ Namespace Foxtable
         Inherits WF.Form
         Friend ReadOnly Ribbon As New WF.TabControl With {.Dock = WF.DockStyle.Top, .Height = 120}
         Friend ReadOnly Caption As New WF.Label With {.Dock = WF.DockStyle.Top}
-        ' No blank add-row line: Mono's grid turns every row the code adds (AddNew) into extra new rows.
+        ' No new-row line: Mono's grid fails when a row is added to a source that two grids show.
         Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill, .AllowUserToAddRows = False}
         Friend ReadOnly Messages As WF.ToolStripStatusLabel() = {New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel}
         Friend ReadOnly Timers As New List(Of WF.Timer)
