@@ -163,7 +163,8 @@ Public Module Ui
 
     ''' <summary>Adds a row in the grid, then types the values (column, value, column, value...) into it.</summary>
     Public Sub AddRow(grid As BindingSource, ParamArray values() As Object)
-        grid.AddNew()
+        Dim row = grid.AddNew()
+        grid.Position = grid.IndexOf(row) ' under Mono the position stays where it was
         TypeIn(grid, values)
     End Sub
 
