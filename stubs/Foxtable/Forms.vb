@@ -101,11 +101,14 @@ Namespace Foxtable
             Host.Raise(Def.@AfterLoad, New FormEventArgs(Me))
         End Sub
 
-        ''' <summary>Hides the form, keeping its controls, then raises AfterClose.</summary>
+        ''' <summary>Hides the form, then raises AfterClose; what was typed is cleared, as the host builds the form anew at its next Open.</summary>
         Public Sub Close()
             If Not Window.Visible Then Return
             Window.Hide()
             Host.Raise(Def.@AfterClose, New FormEventArgs(Me))
+            For Each typed In Named.Values.Where(Function(c) TypeOf c Is WinForm.TextBox OrElse TypeOf c Is WinForm.ComboBox)
+                typed.Text = ""
+            Next
         End Sub
     End Class
 
