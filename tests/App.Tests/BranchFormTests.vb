@@ -101,6 +101,23 @@ Public Class BranchFormTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ExportFormShowsEveryTypeFromTheLastRow()
+        Run(Sub()
+                Dim grid = Open("申请人", "申请", "机构更名")
+                AddRow(grid)
+                AddRow(grid, "申请事项", "机构设立")
+                AddRow(grid)
+                grid.Position = 0
+                Foxtable.Vars("daorushibie") = "ggdr"
+                Ribbon("机构业务", "数据交换", "导出上报数据")
+                Assert.Equal("", Branch.Filter)
+                Assert.Equal(3, Branch.Rows.Count)
+                Assert.Equal(2, Branch.Position)
+                Assert.Equal("sjlr", Foxtable.Vars("daorushibie"))
+            End Sub)
+    End Sub
+
     <Theory>
     <InlineData("机构设立")>
     <InlineData("机构更名")>
