@@ -85,7 +85,7 @@ Namespace Foxtable
             End Get
         End Property
 
-        ''' <summary>Shows the form afresh (its boxes empty), at (x, y) when given (kept on the screen), then raises AfterLoad.</summary>
+        ''' <summary>Shows the form, at (x, y) when given (kept on the screen), then raises AfterLoad.</summary>
         Public Sub Open(Optional x As Integer = -1, Optional y As Integer = -1)
             If Table IsNot Nothing Then GlobalProperties.CurrentTable = Table
             If Window.Visible Then
@@ -97,9 +97,6 @@ Namespace Foxtable
                 Window.StartPosition = WF.FormStartPosition.Manual
                 Window.Location = New Drawing.Point(Math.Min(x, screen.Right - Window.Width), Math.Min(y, screen.Bottom - Window.Height))
             End If
-            For Each box In Named.Values.Where(Function(c) Not TypeOf c Is WF.Button)
-                box.Text = ""
-            Next
             For Each combo In Named.Values.OfType(Of WinForm.ComboBox)()
                 combo.LoadRows()
             Next
@@ -107,11 +104,14 @@ Namespace Foxtable
             Host.Raise(Def.@AfterLoad, New FormEventArgs(Me))
         End Sub
 
-        ''' <summary>Hides the form, keeping its controls, then raises AfterClose.</summary>
+        ''' <summary>Hides the form, then raises AfterClose; what was typed is cleared, as the host builds the form anew at its next Open.</summary>
         Public Sub Close()
             If Not Window.Visible Then Return
             Window.Hide()
             Host.Raise(Def.@AfterClose, New FormEventArgs(Me))
+            For Each typed In Named.Values.Where(Function(c) TypeOf c Is WinForm.TextBox OrElse TypeOf c Is WinForm.ComboBox)
+                typed.Text = ""
+            Next
         End Sub
     End Class
 
