@@ -63,6 +63,7 @@ Namespace Foxtable
                                                    e.Cancel = args.Cancel
                                                End Sub
                 End If
+                If c.@Field IsNot Nothing Then Bind(ctl, c.@Field)
             Next
             AddHandler Window.Activated, Sub() If Table IsNot Nothing Then GlobalProperties.CurrentTable = Table
             AddHandler Window.FormClosing, Sub(s, e)
@@ -70,6 +71,19 @@ Namespace Foxtable
                                                e.Cancel = True
                                                Close()
                                            End Sub
+        End Sub
+
+        ''' <summary>The box shows its column of the current row and writes a new value back when it is left.</summary>
+        Private Sub Bind(box As WF.Control, field As String)
+            box.Tag = field
+            AddHandler Table.Source.CurrentItemChanged, Sub() ShowField(box)
+            AddHandler box.Validated, Sub()
+                                          If Table.Current IsNot Nothing AndAlso CStr(If(Table.Current(field), "")) <> box.Text Then Table.Current(field) = box.Text
+                                      End Sub
+        End Sub
+
+        Private Sub ShowField(box As WF.Control)
+            box.Text = If(Table.Current Is Nothing, "", CStr(If(Table.Current(CStr(box.Tag)), "")))
         End Sub
 
         Public ReadOnly Property Name As String
@@ -100,16 +114,19 @@ Namespace Foxtable
             For Each combo In Named.Values.OfType(Of WinForm.ComboBox)()
                 combo.LoadRows()
             Next
+            For Each box In Named.Values.Where(Function(c) c.Tag IsNot Nothing)
+                ShowField(box)
+            Next
             Window.Show()
             Host.Raise(Def.@AfterLoad, New FormEventArgs(Me))
         End Sub
 
-        ''' <summary>Hides the form, then raises AfterClose; what was typed is cleared, as the host builds the form anew at its next Open.</summary>
+        ''' <summary>Hides the form, then raises AfterClose; what was typed in unbound boxes is cleared, as the host builds the form anew at its next Open.</summary>
         Public Sub Close()
             If Not Window.Visible Then Return
             Window.Hide()
             Host.Raise(Def.@AfterClose, New FormEventArgs(Me))
-            For Each typed In Named.Values.Where(Function(c) TypeOf c Is WinForm.TextBox OrElse TypeOf c Is WinForm.ComboBox)
+            For Each typed In Named.Values.Where(Function(c) (TypeOf c Is WinForm.TextBox OrElse TypeOf c Is WinForm.ComboBox) AndAlso c.Tag Is Nothing)
                 typed.Text = ""
             Next
         End Sub
@@ -170,8 +187,10 @@ Namespace Foxtable
             Friend Sub LoadRows()
                 If RowsOf Is Nothing Then Return
                 Rows = GlobalProperties.DataTables(RowsOf).DataRows.ToList()
+                Dim keep = Text
                 Items.Clear()
                 Items.AddRange(Rows.Select(Function(r) CStr(If(r(Shows), ""))).ToArray())
+                Text = keep
             End Sub
         End Class
 

@@ -138,6 +138,7 @@ Public Class ManagerFormTests
                 Ribbon("高管业务", "核准制", "准入申请")
                 Dim f = Application.OpenForms("核准制数据")
                 Dim tb = Box("核准制数据", "TextBox1")
+                Assert.Equal("g1", tb.Text)
                 For Each typed In {"g1", ""}
                     tb.Focus()
                     tb.Text = typed
@@ -150,6 +151,7 @@ Public Class ManagerFormTests
                 Box("核准制数据", "TextBox18").Focus()
                 Assert.Equal(2, Messages.Count)
                 Assert.Equal("TextBox18", f.ActiveControl.Name)
+                Assert.Equal("g2", Cur("编号"))
             End Sub)
     End Sub
 
