@@ -20,7 +20,7 @@ Namespace Foxtable
         Public ReadOnly Property Forms As New FormCollection
         Public ReadOnly Property FileSys As New FileSysObject
         Public ReadOnly Property Vars As New VarCollection
-        Public ReadOnly Property RibbonTabs As New RibbonTabCollection
+        Public ReadOnly Property RibbonTabs As New NamedCollection(Of RibbonTab)
 
         ''' <summary>The project folder, ending with a separator.</summary>
         Public Property ProjectPath As String

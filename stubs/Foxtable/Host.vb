@@ -96,61 +96,40 @@ Namespace Foxtable
         End Property
     End Class
 
-    Public Class RibbonTabCollection
-        Inherits NamedCollection(Of RibbonTab)
-    End Class
+    ''' <summary>A tab, group or item of the ribbon: Enabled greys its control and what it holds.</summary>
+    Public Class RibbonItem
+        Friend ReadOnly Control As WF.Control
 
-    Public Class RibbonTab
-        Friend ReadOnly Page As WF.TabPage
-        Public ReadOnly Property Groups As New NamedCollection(Of RibbonGroup)
-
-        Friend Sub New(page As WF.TabPage)
-            Me.Page = page
+        Friend Sub New(control As WF.Control)
+            Me.Control = control
         End Sub
 
         Public Property Enabled As Boolean
             Get
-                Return Page.Enabled
+                Return Control.Enabled
             End Get
             Set(value As Boolean)
-                Page.Enabled = value
+                Control.Enabled = value
             End Set
         End Property
     End Class
 
     Public Class RibbonGroup
-        Friend ReadOnly Box As WF.GroupBox
+        Inherits RibbonItem
         Public ReadOnly Property Items As New NamedCollection(Of RibbonItem)
 
         Friend Sub New(box As WF.GroupBox)
-            Me.Box = box
+            MyBase.New(box)
         End Sub
-
-        Public Property Enabled As Boolean
-            Get
-                Return Box.Enabled
-            End Get
-            Set(value As Boolean)
-                Box.Enabled = value
-            End Set
-        End Property
     End Class
 
-    Public Class RibbonItem
-        Friend ReadOnly Button As WF.Button
+    Public Class RibbonTab
+        Inherits RibbonItem
+        Public ReadOnly Property Groups As New NamedCollection(Of RibbonGroup)
 
-        Friend Sub New(button As WF.Button)
-            Me.Button = button
+        Friend Sub New(page As WF.TabPage)
+            MyBase.New(page)
         End Sub
-
-        Public Property Enabled As Boolean
-            Get
-                Return Button.Enabled
-            End Get
-            Set(value As Boolean)
-                Button.Enabled = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>The main window: ribbon, caption and grid of MainTable, status bar, timers.</summary>
