@@ -36,7 +36,7 @@ Namespace Foxtable
             Window.Controls.Add(panel)
             If def.@Table IsNot Nothing Then
                 Table = GlobalProperties.Tables(def.@Table)
-                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .DataSource = Table.Source})
+                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .AllowUserToAddRows = False, .DataSource = Table.Source})
             End If
             For Each c In def.Elements()
                 Dim ctl As WF.Control

@@ -158,7 +158,7 @@ Namespace Foxtable
         Inherits WF.Form
         Friend ReadOnly Ribbon As New WF.TabControl With {.Dock = WF.DockStyle.Top, .Height = 120}
         Friend ReadOnly Caption As New WF.Label With {.Dock = WF.DockStyle.Top}
-        Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill}
+        Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill, .AllowUserToAddRows = False}
         Friend ReadOnly Messages As WF.ToolStripStatusLabel() = {New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel}
         Friend ReadOnly Timers As New List(Of WF.Timer)
 
