@@ -92,7 +92,6 @@ Namespace Foxtable.XLS
             Set(v As Object)
                 Select Case True
                     Case v Is Nothing : Base.SetCellValue(CStr(Nothing))
-                    Case TypeOf v Is Date : Base.SetCellValue(CDate(v).ToString("yyyy-M-d"))
                     Case TypeOf v Is String : Base.SetCellValue(CStr(v))
                     Case IsNumeric(v) : Base.SetCellValue(CDbl(v))
                     Case Else : Base.SetCellValue(CStr(v))
