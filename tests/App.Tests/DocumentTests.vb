@@ -110,12 +110,14 @@ Public Class DocumentTests
             End Sub)
     End Sub
 
-    <Fact>
-    Public Sub C16_FirstReviewWritesTheAgeAtApplication()
+    <Theory>
+    <InlineData("初审人/高管业务/核准制/材料初审", "初审", "生成")>
+    <InlineData("许可人/高管业务/核准制/许可受理", "受理", "导出")>
+    Public Sub C16_FirstReviewWritesTheAgeAtApplication(item As String, form As String, button As String)
         Run(Sub()
-                Go("初审人/高管业务/核准制/材料初审")
-                AddRow(GridOf("初审"), "出生年月", "1980.05", "申请日期", #3/1/2024#)
-                Click("初审", "生成")
+                Go(item)
+                AddRow(GridOf(form), "出生年月", "1980.05", "申请日期", #3/1/2024#)
+                Click(form, button)
                 Assert.Equal("44", Cell(Doc("高管初审材料", "10").GetSheet("10"), 5, 4))
             End Sub)
     End Sub
@@ -248,6 +250,21 @@ Public Class DocumentTests
                 Click("许可审批", "生成批复")
                 Dim s = Doc("机构批复", "公告,文件," & list).GetSheet("文件")
                 Assert.Equal({"示例银行业监督管理分局", "关于" & Unit & "城关社" & title, Unit & ":"}, {Cell(s, 1), Cell(s, 2), Cell(s, 3)})
+            End Sub)
+    End Sub
+
+    <Theory>
+    <InlineData("机构设立", "设立批复", "开业的批复")>
+    <InlineData("机构更名", "显示拟任人拟任高管报告", "变更名称的批复")>
+    <InlineData("机构更址", "更址批复", "变更住所的批复")>
+    <InlineData("机构终止", "终止批复生成", "机构终止的批复")>
+    Public Sub E18_PlainApprovalKeepsEverySheetUnprotected(form As String, button As String, title As String)
+        Run(Sub()
+                Go("申请人/机构业务/申请/" & form)
+                AddRow(GridOf(form), "拟设立机构名称", "城关社", "批复日期", #7/1/2024#)
+                Click(form, button)
+                Dim s = Doc("机构批复", "公告,文件,设立目录,更名目录,更址目录,终止目录", False).GetSheet("文件")
+                Assert.Equal("关于" & Unit & "城关社" & title, Cell(s, 2))
             End Sub)
     End Sub
 
