@@ -22,6 +22,7 @@ Public Class DocumentTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("PATH", OldPath)
+        Directory.Delete(Bin, True)
     End Sub
 
     ''' <summary>Signs in and clicks the ribbon item: "user/tab/group/item".</summary>
