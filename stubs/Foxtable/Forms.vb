@@ -49,7 +49,7 @@ Namespace Foxtable
                     Case Else : ctl = New WF.Button With {.Text = If(c.@Text, c.@Name), .AutoSize = True}
                 End Select
                 ctl.Name = c.@Name
-                If Not TypeOf ctl Is WF.Button Then panel.Controls.Add(New WF.Label With {.Text = c.@Name, .AutoSize = True})
+                If Not TypeOf ctl Is WF.Button Then panel.Controls.Add(New WF.Label With {.Text = If(c.@Field, c.@Name), .AutoSize = True})
                 panel.Controls.Add(ctl)
                 Named(ctl.Name) = ctl
                 Dim click = c.@Click, enter = c.@Enter, validating = c.@Validating, changed = c.@SelectedIndexChanged
@@ -76,7 +76,8 @@ Namespace Foxtable
         ''' <summary>The box shows its column of the current row and writes a new value back when it is left.</summary>
         Private Sub Bind(box As WF.Control, field As String)
             box.Tag = field
-            AddHandler Table.Source.CurrentItemChanged, Sub() ShowField(box)
+            AddHandler Table.Source.PositionChanged, Sub() ShowField(box)
+            AddHandler Table.Source.ListChanged, Sub() ShowField(box)
             AddHandler box.Validated, Sub()
                                           If Table.Current IsNot Nothing AndAlso CStr(If(Table.Current(field), "")) <> box.Text Then Table.Current(field) = box.Text
                                       End Sub

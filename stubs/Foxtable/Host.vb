@@ -135,7 +135,7 @@ Namespace Foxtable
     ''' <summary>The main window: ribbon, caption and grid of MainTable, status bar, timers.</summary>
     Friend Class MainWindow
         Inherits WF.Form
-        Friend ReadOnly Ribbon As New WF.TabControl With {.Dock = WF.DockStyle.Top, .Height = 120}
+        Friend ReadOnly Ribbon As New WF.TabControl With {.Dock = WF.DockStyle.Top, .Height = 150}
         Friend ReadOnly Caption As New WF.Label With {.Dock = WF.DockStyle.Top}
         ' No new-row line: Mono's grid fails when a row is added to a source that two grids show.
         Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill, .AllowUserToAddRows = False}
@@ -144,14 +144,14 @@ Namespace Foxtable
 
         Friend Sub New(root As XElement)
             Text = root.@Name
-            Width = 1000
+            Width = 1200
             Height = 700
             Dim status As New WF.StatusStrip
             status.Items.AddRange(Messages)
             Controls.AddRange({Grid, Caption, Ribbon, status})
             For Each tabDef In root.Element("Ribbon").Elements("Tab")
                 Dim page As New WF.TabPage(tabDef.@Name) With {.Name = tabDef.@Name, .Tag = tabDef.@SelectTab}
-                Dim groups As New WF.FlowLayoutPanel With {.Dock = WF.DockStyle.Fill}
+                Dim groups As New WF.FlowLayoutPanel With {.Dock = WF.DockStyle.Fill, .WrapContents = False, .AutoScroll = True}
                 page.Controls.Add(groups)
                 Dim tab As New RibbonTab(page)
                 GlobalProperties.RibbonTabs.Items(page.Name) = tab

@@ -60,6 +60,8 @@ Public Module Ui
             CopyDir(ProjectSource(), folder)
         End If
         Ui.Folder = folder
+        ' The file dialogs fall back to the desktop folder when the one they remember is gone.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         Answers.Clear()
         Messages.Clear()
         Seen.Clear()
