@@ -36,9 +36,11 @@ Namespace Foxtable
             Window.Controls.Add(panel)
             If def.@Table IsNot Nothing Then
                 Table = GlobalProperties.Tables(def.@Table)
-                ' Rows are added through the forms' own buttons: Mono's grid fails when a row is added
-                ' to a source that two grids show.
-                Window.Controls.Add(New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .TabIndex = 0, .AllowUserToAddRows = False, .DataSource = Table.Source})
+                ' Rows are added through the forms' own buttons or the Insert key: Mono's grid fails when a
+                ' row is added on its new-row line to a source that two grids show.
+                Dim grid As New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .TabIndex = 0, .AllowUserToAddRows = False, .DataSource = Table.Source}
+                AddHandler grid.KeyDown, Sub(s, e) If e.KeyCode = WF.Keys.Insert Then Table.AddNew()
+                Window.Controls.Add(grid)
                 panel.TabIndex = 1
             End If
             For Each c In def.Elements()

@@ -137,7 +137,8 @@ Namespace Foxtable
         Inherits WF.Form
         Friend ReadOnly Ribbon As New WF.TabControl With {.Dock = WF.DockStyle.Top, .Height = 150}
         Friend ReadOnly Caption As New WF.Label With {.Dock = WF.DockStyle.Top}
-        ' No new-row line: Mono's grid fails when a row is added to a source that two grids show.
+        ' No new-row line: Mono's grid fails when a row is added to a source that two grids show. Insert
+        ' adds a row to MainTable instead.
         Friend ReadOnly Grid As New WF.DataGridView With {.Dock = WF.DockStyle.Fill, .AllowUserToAddRows = False}
         Friend ReadOnly Messages As WF.ToolStripStatusLabel() = {New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel, New WF.ToolStripStatusLabel}
         Friend ReadOnly Timers As New List(Of WF.Timer)
@@ -180,6 +181,7 @@ Namespace Foxtable
                 Timers.Add(timer)
             Next
             AddHandler Activated, Sub() GlobalProperties.CurrentTable = GlobalProperties.MainTable
+            AddHandler Grid.KeyDown, Sub(s, e) If e.KeyCode = WF.Keys.Insert Then GlobalProperties.MainTable.AddNew()
         End Sub
 
         Friend Sub ShowTable(t As Table)
