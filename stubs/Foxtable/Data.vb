@@ -148,12 +148,6 @@ Namespace Foxtable
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Rows().Count
-            End Get
-        End Property
-
         Private Function Rows() As List(Of SD.DataRow)
             Return Owner.Base.Rows.Cast(Of SD.DataRow).Where(Function(r) r.RowState <> SD.DataRowState.Deleted).ToList()
         End Function

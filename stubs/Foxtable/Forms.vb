@@ -89,12 +89,6 @@ Namespace Foxtable
             box.Text = If(Table.Current Is Nothing, "", CStr(If(Table.Current(CStr(box.Tag)), "")))
         End Sub
 
-        Public ReadOnly Property Name As String
-            Get
-                Return Def.@Name
-            End Get
-        End Property
-
         ''' <summary>The control of that name, whatever the case of its letters.</summary>
         Public ReadOnly Property Controls(name As String) As Object
             Get
