@@ -1,6 +1,14 @@
 ' Stand-in for the host program's report engine (Foxtable.XLS) on NPOI: a Book opens an .xls template,
-' cells are written by 0-based row and column, Build fills each [mark] placeholder, Save writes the file.
+' cells are written by 0-based row and column, Build fills the template, Save writes the file.
+' Build fills three forms:
+'   [name]                 a mark, the value given by Marks.Add.
+'   <表名> or <表名,filter>  the first cell of a detail row: the row is written once for each row of that
+'                          table as the code has loaded it, in its order (with a filter, only the rows it
+'                          selects), each [列名] in it taking that row's value; the rows below move down,
+'                          the marker goes, and no row is left when none matches.
+'   [表名.列名]             in any other cell, that column of the current row of Tables(表名), "" when none.
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 
@@ -18,20 +26,62 @@ Namespace Foxtable.XLS
             Sheets = New SheetCollection(Me)
         End Sub
 
-        ''' <summary>Replaces every [mark] in the cells' text with its value.</summary>
+        ''' <summary>Fills the marks, the detail rows and the fields of the current records.</summary>
         Public Sub Build()
             For i = 0 To Workbook.NumberOfSheets - 1
-                For Each row As IRow In Workbook.GetSheetAt(i)
-                    For Each c In row.Cells.Where(Function(x) x.CellType = CellType.String)
-                        Dim text = c.StringCellValue
-                        For Each m In Marks.Items
-                            text = text.Replace("[" & m.Key & "]", m.Value)
-                        Next
+                Dim sheet = Workbook.GetSheetAt(i)
+                Dim r = sheet.FirstRowNum
+                While r <= sheet.LastRowNum
+                    Dim row = sheet.GetRow(r)
+                    Dim detail = Regex.Match(If(row?.Cells.FirstOrDefault()?.ToString(), ""), "^<([^,>]+)(?:,(.*))?>$")
+                    If detail.Success Then
+                        r = FillDetail(sheet, r, GlobalProperties.DataTables(detail.Groups(1).Value), detail.Groups(2).Value)
+                        Continue While
+                    End If
+                    For Each c In If(row?.Cells, New List(Of ICell)).Where(Function(x) x.CellType = CellType.String)
+                        Dim text = Fill(c.StringCellValue, AddressOf CurrentField)
                         If text <> c.StringCellValue Then c.SetCellValue(text)
                     Next
-                Next
+                    r += 1
+                End While
             Next
         End Sub
+
+        ''' <summary>Writes the detail row at r once for each selected row of the table; returns the row after them.</summary>
+        Private Function FillDetail(sheet As ISheet, r As Integer, table As DataTable, filter As String) As Integer
+            Dim template = sheet.GetRow(r)
+            Dim cells = template.Cells.Skip(1).Select(Function(c) Tuple.Create(c.ColumnIndex, c.ToString(), c.CellStyle)).ToList()
+            Dim selected As New HashSet(Of Data.DataRow)(table.Base.Select(filter))
+            Dim rows = table.DataRows.Where(Function(x) selected.Contains(x.Base)).ToList()
+            sheet.RemoveRow(template)
+            If rows.Count <> 1 AndAlso r < sheet.LastRowNum Then sheet.ShiftRows(r + 1, sheet.LastRowNum, rows.Count - 1)
+            For k = 0 To rows.Count - 1
+                Dim values = rows(k)
+                Dim row = sheet.CreateRow(r + k)
+                For Each c In cells
+                    Dim cell = row.CreateCell(c.Item1)
+                    cell.CellStyle = c.Item3
+                    cell.SetCellValue(Fill(c.Item2, Function(name) If(table.Base.Columns.Contains(name), If(values(name), ""), Nothing)))
+                Next
+            Next
+            Return r + rows.Count
+        End Function
+
+        ''' <summary>[表名.列名]: that column of the table's current row, "" when there is none.</summary>
+        Private Function CurrentField(name As String) As Object
+            Dim p = name.Split("."c)
+            If p.Length <> 2 OrElse Not GlobalProperties.DataTables.Items.ContainsKey(p(0)) OrElse Not GlobalProperties.DataTables(p(0)).Base.Columns.Contains(p(1)) Then Return Nothing
+            Dim current = GlobalProperties.Tables(p(0)).Current
+            Return If(current Is Nothing, "", If(current(p(1)), ""))
+        End Function
+
+        ''' <summary>Replaces each [mark] by its value, then each other [name] that the lookup knows (not Nothing).</summary>
+        Private Function Fill(text As String, lookup As Func(Of String, Object)) As String
+            For Each m In Marks.Items
+                text = text.Replace("[" & m.Key & "]", m.Value)
+            Next
+            Return Regex.Replace(text, "\[([^\[\]]+)\]", Function(m) CStr(If(lookup(m.Groups(1).Value), m.Value)))
+        End Function
 
         Public Sub Save(path As String)
             Using output = File.Create(Host.LocalPath(path))

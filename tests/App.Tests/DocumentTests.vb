@@ -65,6 +65,16 @@ Public Class DocumentTests
         Return text
     End Function
 
+    ''' <summary>The rows listed from the given one down to the first empty one, each its columns first to last joined by "|".</summary>
+    Private Shared Function Listed(s As ISheet, row As Integer, first As Integer, last As Integer) As String()
+        Dim rows As New List(Of String)
+        While Cell(s, row, first) <> ""
+            rows.Add(String.Join("|", Enumerable.Range(first, last - first + 1).Select(Function(c) Cell(s, row, c))))
+            row += 1
+        End While
+        Return rows.ToArray()
+    End Function
+
     <Fact>
     Public Sub C13_ApplicationPackFillsMarksAndThreeSheets()
         Run(Sub()
@@ -142,13 +152,16 @@ Public Class DocumentTests
     <Theory>
     <InlineData("考试申请表", "高管考试申请表", "申请表")>
     <InlineData("成绩单导出", "高管考试成绩表", "成绩表")>
-    Public Sub C18_C19_ExamFormsOfTheExamDate(button As String, file As String, sheet As String)
+    Public Sub C18_C19_ExamFormsListTheCandidatesOfTheExamDate(button As String, file As String, sheet As String)
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可受理")
-                AddRow(GridOf("受理"), "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
+                AddRow(GridOf("受理"), "拟任人姓名", "张三", "性别", "男", "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
+                AddRow(GridOf("受理"), "拟任人姓名", "李四", "性别", "男", "考试日期", #5/2/2024#, "使用单位简称", "甲分局")
+                AddRow(GridOf("受理"), "拟任人姓名", "王五", "性别", "女", "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
                 Click("受理", button)
                 Dim s = Doc(file, sheet, False).GetSheet(sheet)
                 Assert.Equal({"示例银行业监督管理分局", "申请单位(公章):甲分局"}, {Cell(s, 1), Cell(s, 3)})
+                Assert.Equal({"张三|男", "王五|女"}, Listed(s, 6, 1, 2))
                 Assert.Equal("[上报性质] ='核准制'", Foxtable.DataTables("数据").LoadFilter)
             End Sub)
     End Sub
@@ -171,14 +184,19 @@ Public Class DocumentTests
     End Sub
 
     <Theory>
-    <InlineData("初审人/高管业务/报告制/材料初审", "报告制初审", "材料审批", "报告制高管初审材料")>
-    <InlineData("许可人/高管业务/报告制/许可登记", "报告制备案", "Button640", "高管批复材料")>
-    <InlineData("初审人/机构业务/行政许可/材料初审", "材料初审", "初审材料", "机构初审")>
-    Public Sub D4_D5_E17_DocumentsOfTheTemplateAlone(item As String, form As String, button As String, file As String)
+    <InlineData("初审人/高管业务/报告制/材料初审", "报告制初审", "材料审批", "报告制高管初审材料", "拟任人姓名")>
+    <InlineData("许可人/高管业务/报告制/许可登记", "报告制备案", "Button640", "高管批复材料", "拟任人姓名")>
+    <InlineData("初审人/机构业务/行政许可/材料初审", "材料初审", "初审材料", "机构初审", "拟设立机构名称")>
+    Public Sub D4_D5_E17_DocumentsOfTheCurrentRecord(item As String, form As String, button As String, file As String, col As String)
         Run(Sub()
                 Go(item)
+                AddRow(GridOf(form), col, "城关社")
+                AddRow(GridOf(form), col, "东关社")
                 Click(form, button)
-                Doc(file, "Sheet1")
+                Dim s = Doc(file, "Sheet1").GetSheet("Sheet1")
+                Dim values = Enumerable.Range(0, 5).Select(Function(r) Cell(s, r)).ToList()
+                Assert.Contains("东关社", values)
+                Assert.DoesNotContain("城关社", values)
             End Sub)
     End Sub
 
@@ -270,48 +288,68 @@ Public Class DocumentTests
     End Sub
 
     <Theory>
-    <InlineData("高管业务/高管库/高管统计", "高管统计", "高管", "高管库")>
-    <InlineData("机构业务/机构库/机构统计", "机构统计", "机构", "机构库")>
-    Public Sub G1_G2_UnitStatisticsNeedAUnit(item As String, form As String, sheet As String, table As String)
+    <InlineData("高管业务", "高管库", "高管维护", "高管统计", "高管", "高管库", "高管姓名")>
+    <InlineData("机构业务", "机构库", "机构表", "机构统计", "机构", "机构库", "许可证号")>
+    Public Sub G1_G2_UnitStatisticsNeedAUnitAndListItsRows(tab As String, group As String, entry As String, form As String, sheet As String, table As String, col As String)
         Run(Sub()
-                Go("申请人/" & item)
+                Start("申请人")
+                Ribbon(tab, group, entry)
+                For Each u In {"城关社", "东关社", "西关社"}
+                    AddRow(GridOf(entry), "申请单位", If(u = "东关社", "乙联社", Unit), "单位", u, col, u & "甲")
+                Next
+                Ribbon("系统管理", "数据", "保存数据")
+                Ribbon(tab, group, form)
                 Click(form, "生成")
                 Assert.Equal({"请选择单位!"}, Messages)
                 Assert.False(File.Exists(Path.Combine(Folder, "Results", "机构高管统计.xls")))
                 Foxtable.Forms(form).Controls("ComboBox1").Value = Unit
                 Click(form, "生成")
-                Assert.Equal("单位:" & Unit, Cell(Doc("机构高管统计", sheet).GetSheet(sheet), 2))
+                Dim s = Doc("机构高管统计", sheet).GetSheet(sheet)
+                Assert.Equal("单位:" & Unit, Cell(s, 2))
+                Assert.Equal({"城关社|城关社甲", "西关社|西关社甲"}, Listed(s, 4, 1, 2))
                 Assert.Equal("", Foxtable.DataTables(table).LoadFilter)
             End Sub)
     End Sub
 
     <Theory>
-    <InlineData("核准制", "核准制台帐")>
-    <InlineData("报告制", "报告制台帐")>
-    Public Sub G3_LedgerNeedsYearAndTypeAndKeepsItsSheet(kind As String, sheet As String)
+    <InlineData("核准制", "2024", "核准制台帐", "甲|城关社")>
+    <InlineData("报告制", "2023", "报告制台帐", "丁|东关社")>
+    Public Sub G3_LedgerNeedsYearAndTypeAndListsTheApplicationsOfBoth(kind As String, year As String, sheet As String, expected As String)
         Run(Sub()
-                Go("申请人/高管业务/查询统计/台帐")
+                Go("申请人/高管业务/核准制/准入申请")
+                AddRow(GridOf("核准制数据"), "拟任人姓名", "甲", "拟任职单位", "城关社", "批复日期", #5/6/2024#)
+                AddRow(GridOf("核准制数据"), "拟任人姓名", "乙", "拟任职单位", "城关社", "批复日期", #5/6/2023#)
+                Ribbon("高管业务", "报告制", "备案申报")
+                AddRow(GridOf("报告制数据"), "拟任人姓名", "丙", "拟任职单位", "东关社", "批复日期", #6/1/2024#)
+                AddRow(GridOf("报告制数据"), "拟任人姓名", "丁", "拟任职单位", "东关社", "业务年度", "2023")
+                Ribbon("高管业务", "查询统计", "台帐")
                 Click("台帐", "生成台帐")
-                Foxtable.Forms("台帐").Controls("ComboBox1").Value = "2024"
+                Foxtable.Forms("台帐").Controls("ComboBox1").Value = year
                 Click("台帐", "生成台帐")
                 Assert.Equal({"请输入统计年度!", "请选择上报性质!"}, Messages)
                 Foxtable.Forms("台帐").Controls("ComboBox2").Value = kind
                 Click("台帐", "生成台帐")
-                Doc("高管业务台帐", sheet, False)
+                Assert.Equal({expected}, Listed(Doc("高管业务台帐", sheet, False).GetSheet(sheet), 1, 2, 3))
                 Assert.Equal("", Foxtable.DataTables("数据").LoadFilter)
             End Sub)
     End Sub
 
     <Theory>
-    <InlineData("设立台帐", "设立")>
-    <InlineData("更名台帐", "更名")>
-    <InlineData("Button2", "更址")>
-    <InlineData("终止台帐", "终止")>
-    Public Sub G4_BranchLedgerKeepsTheSheetOfItsButton(button As String, sheet As String)
+    <InlineData("设立台帐", "设立", "城关社,东关社")>
+    <InlineData("更名台帐", "更名", "南关社")>
+    <InlineData("Button2", "更址", "西关社")>
+    <InlineData("终止台帐", "终止", "")>
+    Public Sub G4_BranchLedgerKeepsTheSheetOfItsButtonAndListsItsMatter(button As String, sheet As String, expected As String)
         Run(Sub()
-                Go("申请人/机构业务/查询统计/业务台帐")
+                Start("申请人")
+                For Each entry In {"机构设立|城关社", "机构设立|东关社", "机构更名|南关社", "机构更址|西关社"}
+                    Dim p = entry.Split("|"c)
+                    Ribbon("机构业务", "申请", p(0))
+                    AddRow(GridOf(p(0)), "拟设立机构名称", p(1))
+                Next
+                Ribbon("机构业务", "查询统计", "业务台帐")
                 Click("业务台帐", button)
-                Doc("机构业务台帐", sheet, False)
+                Assert.Equal(expected, String.Join(",", Listed(Doc("机构业务台帐", sheet, False).GetSheet(sheet), 1, 3, 3)))
             End Sub)
     End Sub
 
