@@ -159,6 +159,10 @@ Partial Public Module UserCode
 		Forms("奖罚情况").Open(2147483647, 2147483647)
 	End Sub
 	
+	Public Sub Click_ec3c3226(ByVal e As Foxtable.ControlEventArgs)
+		Forms("拟任职机构现任高管情况").Open()
+	End Sub
+	
 	
 	
 	Public Sub Click_60702818(ByVal e As Foxtable.ControlEventArgs)

@@ -221,6 +221,7 @@ Namespace Foxtable
     Public Class Table
         Friend ReadOnly Owner As DataTable
         Friend ReadOnly Source As BindingSource
+        Private ReadOnly Followed As New HashSet(Of DataGridView)
 
         Friend Sub New(owner As DataTable)
             Me.Owner = owner
@@ -278,6 +279,16 @@ Namespace Foxtable
                 Source.Sort = value
             End Set
         End Property
+
+        ''' <summary>Puts the grid's current cell on the current row whenever Mono's grid leaves it with none, as after the first row of an empty table.</summary>
+        Friend Sub Follow(grid As DataGridView)
+            If Not Followed.Add(grid) Then Return
+            Dim show = Sub()
+                           If grid.DataSource Is Source AndAlso grid.CurrentCell Is Nothing AndAlso Position >= 0 AndAlso Position < grid.Rows.Count Then grid.CurrentCell = grid.Rows(Position).Cells(0)
+                       End Sub
+            AddHandler Source.PositionChanged, Sub() show()
+            AddHandler Source.ListChanged, Sub() show()
+        End Sub
 
         ''' <summary>Adds a row through the table (its events run) and makes it current.</summary>
         Public Sub AddNew()

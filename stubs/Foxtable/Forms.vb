@@ -40,6 +40,7 @@ Namespace Foxtable
                 ' row is added on its new-row line to a source that two grids show.
                 Dim grid As New WF.DataGridView With {.Name = "Table1", .Dock = WF.DockStyle.Top, .Height = 250, .TabIndex = 0, .AllowUserToAddRows = False, .DataSource = Table.Source}
                 AddHandler grid.KeyDown, Sub(s, e) If e.KeyCode = WF.Keys.Insert Then Table.AddNew()
+                Table.Follow(grid)
                 Window.Controls.Add(grid)
                 panel.TabIndex = 1
             End If
@@ -54,6 +55,8 @@ Namespace Foxtable
                 If Not TypeOf ctl Is WF.Button Then panel.Controls.Add(New WF.Label With {.Text = If(c.@Field, c.@Name), .AutoSize = True})
                 panel.Controls.Add(ctl)
                 Named(ctl.Name) = ctl
+                ' Bound first, so that a pick is in its column before the control's own handlers run.
+                If c.@Field IsNot Nothing Then Bind(ctl, c.@Field)
                 Dim click = c.@Click, enter = c.@Enter, validating = c.@Validating, changed = c.@SelectedIndexChanged
                 If click IsNot Nothing Then AddHandler ctl.Click, Sub() Host.Raise(click, New ControlEventArgs(Me, ctl))
                 If enter IsNot Nothing Then AddHandler ctl.Enter, Sub() Host.Raise(enter, New ControlEventArgs(Me, ctl))
@@ -65,7 +68,6 @@ Namespace Foxtable
                                                    e.Cancel = args.Cancel
                                                End Sub
                 End If
-                If c.@Field IsNot Nothing Then Bind(ctl, c.@Field)
             Next
             AddHandler Window.Activated, Sub() If Table IsNot Nothing Then GlobalProperties.CurrentTable = Table
             AddHandler Window.FormClosing, Sub(s, e)
@@ -75,18 +77,27 @@ Namespace Foxtable
                                            End Sub
         End Sub
 
-        ''' <summary>The box shows its column of the current row and writes a new value back when it is left.</summary>
+        ''' <summary>The box shows its column of the current row; a pick, or a new value when the box is left, is written back.</summary>
         Private Sub Bind(box As WF.Control, field As String)
             box.Tag = field
             AddHandler Table.Source.PositionChanged, Sub() ShowField(box)
             AddHandler Table.Source.ListChanged, Sub() ShowField(box)
-            AddHandler box.Validated, Sub()
-                                          If Table.Current IsNot Nothing AndAlso CStr(If(Table.Current(field), "")) <> box.Text Then Table.Current(field) = box.Text
-                                      End Sub
+            AddHandler box.Validated, Sub() Store(box)
+            If TypeOf box Is WF.ComboBox Then AddHandler CType(box, WF.ComboBox).SelectedIndexChanged, Sub() If Not Showing Then Store(box)
         End Sub
 
+        Private Sub Store(box As WF.Control)
+            Dim field = CStr(box.Tag)
+            If Table.Current IsNot Nothing AndAlso CStr(If(Table.Current(field), "")) <> box.Text Then Table.Current(field) = box.Text
+        End Sub
+
+        ''' <summary>True while the form itself puts values in its boxes, which are no picks.</summary>
+        Private Showing As Boolean
+
         Private Sub ShowField(box As WF.Control)
+            Showing = True
             box.Text = If(Table.Current Is Nothing, "", CStr(If(Table.Current(CStr(box.Tag)), "")))
+            Showing = False
         End Sub
 
         ''' <summary>The control of that name, whatever the case of its letters.</summary>
@@ -108,9 +119,11 @@ Namespace Foxtable
                 Window.StartPosition = WF.FormStartPosition.Manual
                 Window.Location = New Drawing.Point(Math.Min(x, screen.Right - Window.Width), Math.Min(y, screen.Bottom - Window.Height))
             End If
+            Showing = True
             For Each combo In Named.Values.OfType(Of WinForm.ComboBox)()
                 combo.LoadRows()
             Next
+            Showing = False
             For Each box In Named.Values.Where(Function(c) c.Tag IsNot Nothing)
                 ShowField(box)
             Next
@@ -118,12 +131,13 @@ Namespace Foxtable
             Host.Raise(Def.@AfterLoad, New FormEventArgs(Me))
         End Sub
 
-        ''' <summary>Hides the form, then raises AfterClose; what was typed in unbound boxes is cleared, as the host builds the form anew at its next Open.</summary>
+        ''' <summary>Hides the form, then raises AfterClose; what was typed or picked in unbound boxes is cleared, as the host builds the form anew at its next Open.</summary>
         Public Sub Close()
             If Not Window.Visible Then Return
             Window.Hide()
             Host.Raise(Def.@AfterClose, New FormEventArgs(Me))
             For Each typed In Named.Values.Where(Function(c) (TypeOf c Is WinForm.TextBox OrElse TypeOf c Is WinForm.ComboBox) AndAlso c.Tag Is Nothing)
+                If TypeOf typed Is WF.ComboBox Then CType(typed, WF.ComboBox).SelectedIndex = -1
                 typed.Text = ""
             Next
         End Sub

@@ -186,6 +186,7 @@ Namespace Foxtable
 
         Friend Sub ShowTable(t As Table)
             Grid.DataSource = t.Source
+            t.Follow(Grid)
             Caption.Text = t.Name
         End Sub
 

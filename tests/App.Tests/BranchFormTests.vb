@@ -199,13 +199,13 @@ Public Class BranchFormTests
                 Click(form, list)
                 Assert.True(Shown(list))
                 For i = 1 To answers.Length - 1
-                    Box(list, "ComboBox" & i).Value = answers(i - 1).ToString()
+                    Pick(list, "ComboBox" & i, answers(i - 1))
                 Next
                 Click(list, ok)
                 Assert.Equal("数据填写不完整,请检查!", Messages.Last())
                 Assert.True(Shown(list))
                 Assert.Null(Branch.Current(col))
-                Box(list, "ComboBox" & answers.Length).Value = answers.Substring(answers.Length - 1)
+                Pick(list, "ComboBox" & answers.Length, answers.Substring(answers.Length - 1))
                 Click(list, ok)
                 Assert.False(Shown(list))
                 Assert.Equal(answers, Branch.Current(col))
@@ -216,6 +216,11 @@ Public Class BranchFormTests
                 AddRow(grid)
                 Click(form, list)
                 Assert.Null(Box(list, "ComboBox1").Value)
+                For i = 1 To answers.Length
+                    Pick(list, "ComboBox" & i, answers(i - 1))
+                Next
+                Click(list, ok)
+                Assert.Equal(answers, Branch.Current(col))
             End Sub)
     End Sub
 
@@ -281,6 +286,7 @@ Public Class BranchFormTests
                 Assert.Equal({"甲社", "乙社"}, combo.Items.Cast(Of String))
                 combo.SelectedIndex = 1
                 Assert.Equal("乙路2号", Branch.Current(col))
+                Assert.Equal(If(form = "机构终止", "乙社", Nothing), Branch.Current("并入机构"))
             End Sub)
     End Sub
 

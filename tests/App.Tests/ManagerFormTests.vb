@@ -252,6 +252,18 @@ Public Class ManagerFormTests
     End Sub
 
     <Fact>
+    Public Sub FirstRowOfAnEmptyTableHasTheGridCursor()
+        Run(Sub()
+                Start()
+                Ribbon("高管业务", "核准制", "准入申请")
+                Click("核准制数据", "增加记录")
+                For Each grid In {Find(Of DataGridView)(Application.OpenForms("核准制数据"), "Table1"), Window.Controls.OfType(Of DataGridView).First()}
+                    Assert.Equal(0, grid.CurrentCell?.RowIndex)
+                Next
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AwardsAndIncumbentAreKeptOnTheRecord()
         Run(Sub()
                 Start()
@@ -265,22 +277,21 @@ Public Class ManagerFormTests
                 Assert.False(Shown("奖罚情况"))
                 Assert.Equal("记功", Cur("奖罚情况1"))
                 Assert.Null(Cur("奖罚情况2"))
-                ' No handler opens this form; it is opened the way the host opens any form.
-                Foxtable.Forms("拟任职机构现任高管情况").Open()
+                Click("核准制数据", "现任高管")
                 Box("拟任职机构现任高管情况", "TextBox1").Text = "李四"
                 Box("拟任职机构现任高管情况", "TextBox3").Text = "主任"
                 Click("拟任职机构现任高管情况", "设置现任高管")
                 Assert.False(Shown("拟任职机构现任高管情况"))
                 Assert.Equal("李四", Cur("现任姓名"))
                 Assert.Equal("主任", Cur("现任拟任职务"))
-                Foxtable.Forms("拟任职机构现任高管情况").Open()
+                Click("核准制数据", "现任高管")
                 Assert.Equal("李四", Box("拟任职机构现任高管情况", "TextBox1").Text)
                 Click("拟任职机构现任高管情况", "关闭")
                 Assert.False(Shown("拟任职机构现任高管情况"))
             End Sub)
     End Sub
 
-    ''' <summary>A checklist is saved as one answer per box, only when every box is answered, and loads back for its own record only.</summary>
+    ''' <summary>A checklist is saved as one answer per box, only when every box is answered, and loads back for its own record only; the next record takes the same picks.</summary>
     <Theory>
     <InlineData("申请人", "准入申请", "核准制数据", "录入任职状态调查表", "任职状态意见表", 15, "按钮4", "无")>
     <InlineData("初审人", "材料初审", "初审", "任职资格审核表", "任职资格审核表", 18, "确定", "是")>
@@ -293,19 +304,23 @@ Public Class ManagerFormTests
                 GridOf(form).Position = 0
                 Click(form, opener)
                 For i = 1 To n - 1
-                    Box(dialog, "ComboBox" & i).Text = answer
+                    Pick(dialog, "ComboBox" & i, answer)
                 Next
                 Click(dialog, save)
                 Assert.Equal("数据填写不完整,请检查!", Messages.Last)
                 Assert.True(Shown(dialog))
-                Box(dialog, "combobox" & n).Text = answer
+                Pick(dialog, "combobox" & n, answer)
                 Click(dialog, save)
                 Assert.False(Shown(dialog))
                 Assert.Equal(New String(answer(0), n), Cur(dialog))
                 GridOf(form).Position = 1
                 Click(form, opener)
                 Assert.Equal("", Box(dialog, "ComboBox1").Text)
-                CloseForm(dialog)
+                For i = 1 To n
+                    Pick(dialog, "ComboBox" & i, answer)
+                Next
+                Click(dialog, save)
+                Assert.Equal(New String(answer(0), n), Cur(dialog))
                 GridOf(form).Position = 0
                 Click(form, opener)
                 Assert.Equal(answer, Box(dialog, "ComboBox" & n).Text)

@@ -178,6 +178,12 @@ Public Module Ui
         grid.EndEdit()
     End Sub
 
+    ''' <summary>Picks the item from the drop-down list of the project form's box, as a user does.</summary>
+    Public Sub Pick(form As String, box As String, item As String)
+        Dim combo = CType(Foxtable.Forms(form).Controls(box), ComboBox)
+        combo.SelectedIndex = combo.Items.IndexOf(item)
+    End Sub
+
     ''' <summary>Clicks the button of that name on the project form, as a user does.</summary>
     Public Sub Click(form As String, button As String)
         CType(Foxtable.Forms(form).Controls(button), Button).PerformClick()
