@@ -26,22 +26,22 @@ Partial Public Module UserCode
             e.DataTable.Save()
         End If
         If e.DataCol.Name = "补正日期" Then
-            e.DataRow("补正通知书字") = e.DataRow("补正日期").year
+            e.DataRow("补正通知书字") = If(e.DataRow.IsNull("补正日期"), Nothing, e.DataRow("补正日期").year)
         End If
 
         If e.DataCol.Name = "不予受理日期" Then
-            e.DataRow("不予受理字") = e.DataRow("不予受理日期").year
+            e.DataRow("不予受理字") = If(e.DataRow.IsNull("不予受理日期"), Nothing, e.DataRow("不予受理日期").year)
         End If
         If e.DataCol.Name = "受理日期" Then
-            e.DataRow("受理通知书字") = e.DataRow("受理日期").year
+            e.DataRow("受理通知书字") = If(e.DataRow.IsNull("受理日期"), Nothing, e.DataRow("受理日期").year)
         End If
 
         If e.DataCol.Name = "考试日期及时间" Then
             ' This drops the time part and keeps only the date.
-            e.DataRow("考试日期") = e.DataRow("考试日期及时间").Date
+            e.DataRow("考试日期") = If(e.DataRow.IsNull("考试日期及时间"), Nothing, e.DataRow("考试日期及时间").Date)
         End If
         If e.DataCol.Name = "批复日期" Then
-            e.DataRow("台帐年度") = e.DataRow("批复日期").year
+            e.DataRow("台帐年度") = If(e.DataRow.IsNull("批复日期"), Nothing, e.DataRow("批复日期").year)
         End If
 
     End Sub

@@ -38,18 +38,18 @@ Partial Public Module UserCode
 
         If e.DataCol.Name = "不予受理日期" Then
 
-            e.DataRow("不予受理字") = e.DataRow("不予受理日期").year
+            e.DataRow("不予受理字") = If(e.DataRow.IsNull("不予受理日期"), Nothing, e.DataRow("不予受理日期").year)
 
         End If
         If e.DataCol.Name = "受理日期" Then
 
-            e.DataRow("受理通知书字") = e.DataRow("受理日期").year
+            e.DataRow("受理通知书字") = If(e.DataRow.IsNull("受理日期"), Nothing, e.DataRow("受理日期").year)
 
         End If
         If e.DataCol.Name = "补正日期" Then
 
 
-            e.DataRow("补正通知书字") = e.DataRow("补正日期").year
+            e.DataRow("补正通知书字") = If(e.DataRow.IsNull("补正日期"), Nothing, e.DataRow("补正日期").year)
 
         End If
 
