@@ -52,13 +52,13 @@ Partial Public Module UserCode
             If ofd.ShowDialog() = DialogResult.OK Then
                 Dim mdbcPATH As String       '加码文件路径               
                 Dim mdbPATH As String      '打开文件路径
+                mdbcPATH = ofd.FileName
+                mdbPATH = mdbcPATH.TrimEnd("c"c)
+                EncryptFunction.DecryptFile(mdbcPATH, mdbPATH, "<BACKUP_KEY>")
                 DataTables!数据.DataRows.Clear(True)
                 DataTables!机构.DataRows.Clear(True)
                 DataTables!高管库.DataRows.Clear(True)
                 DataTables!机构库.DataRows.Clear(True)
-                mdbcPATH = ofd.FileName
-                mdbPATH = mdbcPATH.TrimEnd("c"c)
-                EncryptFunction.DecryptFile(mdbcPATH, mdbPATH, "<BACKUP_KEY>")
                 '加载上报数据
                 Dim mr As Merger
                 mr = New Merger()
