@@ -342,7 +342,7 @@ Partial Public Module UserCode
 		Dim ct2 As String
 		ct2 = cmd.ExecuteScalar 
 		
-		If CType (ct2,Double) > 1 Or e.Sender.Value Is Nothing Then
+		If CType (ct2,Double) > 1 Or (CType (ct2,Double) = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
 			MessageBox.Show ("编号不能重复或为空!","提示")
 			e.Sender.Value = Nothing
 			e.Cancel = True 

@@ -13,8 +13,8 @@ Partial Public Module UserCode
             Dim Str1, Str2, Str4, Str5 As String
             Dim tb5 As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
             tb5.Value = ""
-            ' This takes the first standard row for the proposed level, and the checks below
-            ' assume such a row exists.
+            ' This takes the first standard row for the proposed level. Without one, the 学历 and
+            ' 工作年限 checks below fail.
             Dim dr As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("拟任级别标准").Find("拟任级别='" & Time.Current("拟任级别") & "'", "", 0)
 
             ' Applicants get three checks. Every other user gets five and is labelled as the
@@ -25,7 +25,7 @@ Partial Public Module UserCode
                 tb5.Value = "初审阶段\审批阶段"
             End If
             ' A candidate passes when their 学历基数 is at or below the standard's value.
-            If Time.Current("学历基数") <= dr("学历基数") Then
+            If dr IsNot Nothing AndAlso Time.Current("学历基数") <= dr("学历基数") Then
                 Str1 = "y"
                 tb5.Value = tb5.Value & vbCrLf & vbCrLf & "学    历:通过"
             Else
@@ -37,7 +37,7 @@ Partial Public Module UserCode
             ' economic years and the financial years within them meet theirs. Example: standard 5,
             ' or 8 with 3; a candidate with 4, 9 and 3 passes by the second route. The candidate
             ' column 金融从业年限 is compared with the standard column 金融工作年限.
-            If Time.Current("金融从业年限") >= dr("金融工作年限") Or (Time.Current("经济工作年限") >= dr("经济工作年限") And Time.Current("其中金融年限") >= dr("其中金融年限")) Then
+            If dr IsNot Nothing AndAlso (Time.Current("金融从业年限") >= dr("金融工作年限") Or (Time.Current("经济工作年限") >= dr("经济工作年限") And Time.Current("其中金融年限") >= dr("其中金融年限"))) Then
                 Str2 = "y"
                 tb5.Value = tb5.Value & vbCrLf & "工作年限:通过"
             Else
@@ -104,8 +104,11 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_73c6912c(ByVal e As Foxtable.FormEventArgs)  '数据录入 窗体 载入之后
-        ' The entry form shows only 核准制 rows, and the filter is cleared again on close.
+        ' The entry form shows only 核准制 rows, and the filter is cleared again on close. New rows
+        ' get that type, as the 报告制 forms set theirs.
         Foxtable.GlobalProperties.Tables("数据").Filter = "[上报性质] ='核准制'"
+        Foxtable.GlobalProperties.Tables("报表").Current("高管审批") = "核准制"
+        Foxtable.GlobalProperties.Vars("daorushibie") = "sjlr"
 
         With Foxtable.GlobalProperties.Tables("数据")
             ' Opens on the last visible row.
@@ -209,9 +212,9 @@ Partial Public Module UserCode
         ' inside the SQL literal.
         cmd.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & CStr(e.Sender.Value & "").Replace("'", "''") & "'"
         Dim result As String = cmd.ExecuteScalar()
-        ' A count of 1 is accepted; only two or more stored rows with this id, or an empty box, is
-        ' rejected.
-        If result > 1 Or e.Sender.Value Is Nothing Then
+        ' A count of 1 is accepted for the current row's own id only; another stored row with this
+        ' id, or an empty box, is rejected.
+        If result > 1 Or (result = 1 AndAlso (Foxtable.GlobalProperties.Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Foxtable.GlobalProperties.Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             ' Clearing the value and cancelling keeps focus in the box until a valid id is
             ' entered.
@@ -318,9 +321,8 @@ Partial Public Module UserCode
         Dim pro As New Foxtable.Process
         pro.File = Foxtable.GlobalProperties.ProjectPath & "Results\高管考试成绩表.xls"
         pro.Start()
-        ' This restores the same filter the entry form sets on load. Without it the table would
-        ' stay limited to one exam date.
-        Foxtable.GlobalProperties.DataTables("数据").LoadFilter = "[上报性质] ='核准制'"
+        ' This loads all rows again. Without it the table would stay limited to one exam date.
+        Foxtable.GlobalProperties.DataTables("数据").LoadFilter = ""
         Foxtable.GlobalProperties.DataTables("数据").Load(True)
         With Foxtable.GlobalProperties.Tables("数据")
             .Position = .Rows.Count - 1

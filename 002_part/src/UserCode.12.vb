@@ -130,6 +130,8 @@ End Sub
 Public Sub AfterLoad_804092d5(ByVal e As Foxtable.FormEventArgs)
     ' Shows only 核准制 records and moves to the last visible row.
     Tables("数据").Filter = "[上报性质] ='核准制'"
+    Tables("报表").Current("高管审批") = "核准制"
+    Vars("daorushibie") = "sjlr"
     Tables("数据").Position =Tables("数据").Rows.Count-1
 End Sub
 	
@@ -152,8 +154,8 @@ Dim com As New Foxtable.SQLCommand()
 ' Doubles single quotes so the value stays a single string literal in the SQL.
 com.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='"&Replace("" & e.Sender.Value, "'", "''")&"'"
 Dim NoNum As String = com.ExecuteScalar()
-	' A count of 1 passes; only more than one match, or no value, is rejected.
-	If NoNum>1 Or e.Sender.Value Is Nothing Then
+	' A count of 1 passes only for the current row's own number; another match, or no value, is rejected.
+	If NoNum>1 Or (NoNum=1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
 	MessageBox.Show("编号不能重复或为空!","提示")
 	' Clears the value and cancels validation, so focus stays on the control until a usable number
 	' is entered.

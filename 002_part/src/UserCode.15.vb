@@ -14,7 +14,7 @@ Partial Public Module UserCode
 
         YSelect.CommandText = ("SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'")
         Dim YPost As String = YSelect.ExecuteScalar
-        If (YPost > 1) Or (e.Sender.Value Is Nothing) Then
+        If (YPost > 1) Or (YPost = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or (e.Sender.Value Is Nothing) Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True
@@ -68,6 +68,8 @@ Partial Public Module UserCode
     Public Sub AfterLoad_a47c379a(ByVal e As Foxtable.FormEventArgs)
         '打开窗体后触发事件
         Foxtable.GlobalProperties.Tables("数据").Filter = "[上报性质] ='核准制'"
+        Foxtable.GlobalProperties.Tables("报表").Current("高管审批") = "核准制"
+        Foxtable.GlobalProperties.Vars("daorushibie") = "sjlr"
 
         Dim da As Foxtable.Table = GlobalProperties.Tables("数据")
         da.Position = da.Rows.Count - 1
@@ -463,6 +465,7 @@ Partial Public Module UserCode
 
         m = R("成员1") & "|" & R("成员2") & "|" & R("成员3") & "|" & R("成员4")
         Dim mcy() As String = m.Split("|")
+        ReDim Preserve mcy(19)
 
         Dim i As Integer
         For i = 0 To 19

@@ -126,7 +126,7 @@ Partial Public Module UserCode
         Dim cmd As New SQLCommand
         cmd.CommandText = "SELECT count(编号) FROM {机构} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'"
         Dim v As String = cmd.ExecuteScalar()
-        If v > 1 Or e.Sender.Value Is Nothing Then
+        If v > 1 Or (v = 1 AndAlso (Tables("机构").Current Is Nothing OrElse e.Sender.Value <> Tables("机构").Current("编号"))) Or e.Sender.Value Is Nothing Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True

@@ -120,9 +120,9 @@ Partial Public Module UserCode
         ' literal.
         sqlCmd.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'"
         Dim z As String = sqlCmd.ExecuteScalar
-        ' A count of 1 is accepted, so the row being edited may be among the matches. Only two or
-        ' more matches, or an empty value, is rejected. Cancelling keeps focus on the control.
-        If z > 1 Or e.Sender.Value Is Nothing Then MessageBox.Show("编号不能重复或为空!", "提示") : e.Sender.Value = Nothing : e.Cancel = True
+        ' A count of 1 is accepted only when the match is the row being edited. Two or more
+        ' matches, or an empty value, is rejected. Cancelling keeps focus on the control.
+        If z > 1 Or (z = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then MessageBox.Show("编号不能重复或为空!", "提示") : e.Sender.Value = Nothing : e.Cancel = True
     End Sub
     Sub Click_dbc34e17(ByVal e As Foxtable.ControlEventArgs) '条件审核
         Dim J As Foxtable.Row = Tables("机构").Current

@@ -357,7 +357,7 @@ Partial Public Module UserCode
             Return
         End If
         ' The branch is matched on both 申请单位 and 拟任职单位. The first match is used.
-        Dim tRow As Foxtable.DataRow = GlobalProperties.DataTables("机构库").Find("申请单位 = '" & t.Item("申请单位") & "'and 单位 = '" & t.Item("拟任职单位") & "'", "", 0)
+        Dim tRow As Foxtable.DataRow = GlobalProperties.DataTables("机构库").Find("申请单位 = '" & Replace(t.Item("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(t.Item("拟任职单位") & "", "'", "''") & "'", "", 0)
 
         If tRow Is Nothing = False Then
             Dim r As DialogResult = MessageBox.Show(tRow("单位") & "上次更新时间是:" & tRow("批复日期") & ",现任高管是:" & tRow("拟任人姓名") & ",更新吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
@@ -372,7 +372,7 @@ Partial Public Module UserCode
                 End If
                 ' One 高管库 row is kept per unit and position. Matching on all three fields makes a
                 ' new appointee replace the holder of that post.
-                Dim tRow2 As Foxtable.DataRow = GlobalProperties.DataTables("高管库").Find("申请单位 = '" & t.Item("申请单位") & "'and 单位 = '" & t.Item("拟任职单位") & "'and 拟任职务 = '" & t.Item("拟任职务") & "'", "", 0)
+                Dim tRow2 As Foxtable.DataRow = GlobalProperties.DataTables("高管库").Find("申请单位 = '" & Replace(t.Item("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(t.Item("拟任职单位") & "", "'", "''") & "'and 拟任职务 = '" & Replace(t.Item("拟任职务") & "", "'", "''") & "'", "", 0)
 
                 If tRow2 Is Nothing = False Then
                     tRow2("高管姓名") = t.Item("拟任人姓名")

@@ -171,9 +171,9 @@ Partial Public Module UserCode
         ' Doubling single quotes keeps the entered value inside the SQL string literal.
         R.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(CStr(e.Sender.Value), "'", "''") & "'"
         Dim T As String = R.ExecuteScalar()
-        ' A count of one passes; the entry is rejected only when more than one stored row has this
-        ' number, or when the value is empty.
-        If T > 1 Or e.Sender.Value Is Nothing Then
+        ' The entry is rejected when another stored row has this number (the current row holds it
+        ' only when it is unchanged), or when the value is empty.
+        If T > 1 Or (T = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True

@@ -333,9 +333,9 @@ Partial Public Module UserCode
         ' Doubling single quotes keeps the value inside the SQL literal.
         cmd.CommandText = "SELECT count(编号) FROM {机构} WHERE 编号='" & Replace(Convert.ToString(e.Sender.Value), "'", "''") & "'"
         Dim str As String = cmd.ExecuteScalar()
-        ' A count of 1 is allowed, so only a second matching 编号 is treated as a duplicate. An
-        ' empty value is rejected as well.
-        If str > 1 Or e.Sender.Value Is Nothing Then
+        ' A count of 1 is allowed only for the current row's own 编号; any other match is a
+        ' duplicate. An empty value is rejected as well.
+        If str > 1 Or (str = 1 AndAlso (Tables("机构").Current Is Nothing OrElse e.Sender.Value <> Tables("机构").Current("编号"))) Or e.Sender.Value Is Nothing Then
             System.Windows.Forms.MessageBox.Show("编号不能重复或为空!", "提示")
             ' Clears the value and cancels the change, so the control keeps the user on the field.
             e.Sender.Value = Nothing

@@ -11,9 +11,9 @@ Partial Public Module UserCode
         ' cannot end the string literal.
         Dim s As String = cmd.ExecuteScalar
 
-        ' Only a count above 1 is rejected, so a number held by just one row in 机构 passes. A value
+        ' A number held by two rows, or by one row other than the current one, is rejected. A value
         ' of Nothing is rejected as blank.
-        If s > 1 Or e.Sender.Value Is Nothing Then
+        If s > 1 Or (s = 1 AndAlso (GlobalProperties.Tables("机构").Current Is Nothing OrElse e.Sender.Value <> GlobalProperties.Tables("机构").Current("编号"))) Or e.Sender.Value Is Nothing Then
 
             MessageBox.Show("编号不能重复或为空!", "提示")
             ' The box is cleared and Cancel is set, which keeps focus here until a valid number is
@@ -566,9 +566,8 @@ Partial Public Module UserCode
         p.Start()
 
 
-        ' Afterwards 数据 is reloaded with the 核准制 filter rather than all rows, and the last row is
-        ' selected.
-        GlobalProperties.DataTables("数据").LoadFilter = "[上报性质] ='核准制'"
+        ' Afterwards 数据 is reloaded with all rows, and the last row is selected.
+        GlobalProperties.DataTables("数据").LoadFilter = ""
         GlobalProperties.DataTables("数据").Load(True)
 
         GlobalProperties.Tables("数据").Position = GlobalProperties.Tables("数据").Rows.Count - 1

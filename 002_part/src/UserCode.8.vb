@@ -175,9 +175,9 @@ Partial Public Module UserCode
         ' literal.
         cmd.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(CStr(e.Sender.Value), "'", "''") & "'"
         Dim str As String = cmd.ExecuteScalar
-        ' The count is compared against 1, so a number stored on exactly one row is accepted. On
+        ' A number stored on one row is accepted only when that row is the current one. On
         ' rejection the field is cleared and Cancel keeps the focus on it.
-        If (str > 1) Or (e.Sender.Value Is Nothing) Then
+        If (str > 1) Or (str = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or (e.Sender.Value Is Nothing) Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True

@@ -101,14 +101,14 @@ Partial Public Module UserCode
                 ' A manager counts as already present when name, 申请单位 and 单位 all match. If the
                 ' file holds two identical rows, the first pass copies both, and the second is
                 ' then reported as existing.
-                dr2 = GlobalProperties.DataTables("高管库").Find("高管姓名 ='" & dr1("高管姓名") & "' and 申请单位='" & dr1("申请单位") & "' and 单位='" & dr1("单位") & "'")
+                dr2 = GlobalProperties.DataTables("高管库").Find("高管姓名 ='" & Replace(dr1("高管姓名") & "", "'", "''") & "' and 申请单位='" & Replace(dr1("申请单位") & "", "'", "''") & "' and 单位='" & Replace(dr1("单位") & "", "'", "''") & "'")
                 If dr2 Is Nothing Then
                     Dim f As New Filler()
                     f.SourceTable = GlobalProperties.DataTables("高管库初录")
                     f.DataTable = GlobalProperties.DataTables("高管库")
                     ' The filter uses the same three fields as the Find above, so only the rows
                     ' that were just found missing are copied.
-                    f.Filter = "高管姓名 ='" & dr1("高管姓名") & "' and 申请单位='" & dr1("申请单位") & "' and 单位='" & dr1("单位") & "'"
+                    f.Filter = "高管姓名 ='" & Replace(dr1("高管姓名") & "", "'", "''") & "' and 申请单位='" & Replace(dr1("申请单位") & "", "'", "''") & "' and 单位='" & Replace(dr1("单位") & "", "'", "''") & "'"
                     f.Fill()
                     GlobalProperties.DataTables("高管库").Save()
                 Else
@@ -140,9 +140,10 @@ Partial Public Module UserCode
         ' Quotes are doubled so the number can sit inside a SQL string literal.
         sql.CommandText = "SELECT count(编号) FROM {机构} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'"
         t = sql.ExecuteScalar()
-        ' A count of 1 is accepted, so only two or more stored rows with this number are rejected.
-        ' An empty value is rejected too. Clearing it and cancelling keeps focus in the box.
-        If t > 1 Or e.Sender.Value Is Nothing Then
+        ' A count of 1 is accepted only when it is the current row's own number, so a number
+        ' stored on another row is rejected. An empty value is rejected too. Clearing it and
+        ' cancelling keeps focus in the box.
+        If t > 1 Or (t = 1 AndAlso (GlobalProperties.Tables("机构").Current Is Nothing OrElse e.Sender.Value <> GlobalProperties.Tables("机构").Current("编号"))) Or e.Sender.Value Is Nothing Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True
@@ -291,7 +292,7 @@ Partial Public Module UserCode
         Dim dr2, dr3 As Foxtable.DataRow
         For Each dr2 In GlobalProperties.DataTables("机构更新").DataRows
             ' A branch matches only when 申请单位, 单位 and 许可证号 are all equal.
-            dr3 = GlobalProperties.DataTables("机构库").Find("申请单位='" & dr2.Item("申请单位") & "'and 单位='" & dr2.Item("单位") & "'and 许可证号='" & dr2.Item("许可证号") & "'")
+            dr3 = GlobalProperties.DataTables("机构库").Find("申请单位='" & Replace(dr2.Item("申请单位") & "", "'", "''") & "'and 单位='" & Replace(dr2.Item("单位") & "", "'", "''") & "'and 许可证号='" & Replace(dr2.Item("许可证号") & "", "'", "''") & "'")
             If dr3 IsNot Nothing Then
                 dr3.Item("存款余额") = dr2.Item("存款余额")
                 dr3.Item("贷款余额") = dr2.Item("贷款余额")
@@ -318,11 +319,11 @@ Partial Public Module UserCode
     Public Sub Validating_53dc741d(ByVal e As Foxtable.ControlEventArgs)
         Dim sql As New SQLCommand
         Dim t As String
-        ' Same rule as the 机构 check: quotes doubled, a count of 1 is allowed, and empty values are
-        ' refused.
+        ' Same rule as the 机构 check: quotes doubled, a count of 1 is allowed for the current row's
+        ' own number only, and empty values are refused.
         sql.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'"
         t = sql.ExecuteScalar()
-        If t > 1 Or e.Sender.Value Is Nothing Then
+        If t > 1 Or (t = 1 AndAlso (GlobalProperties.Tables("数据").Current Is Nothing OrElse e.Sender.Value <> GlobalProperties.Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True
@@ -338,11 +339,12 @@ Partial Public Module UserCode
     Public Sub AfterLoad_566ec8cb(ByVal e As Foxtable.FormEventArgs)
         Dim dr As Foxtable.Row = GlobalProperties.Tables("数据").Current
         Dim txtBox As Foxtable.WinForm.TextBox
-        ' Each of the six 简历 fields must hold four "|"-separated parts so the split yields the 24
-        ' pieces read below, e.g. six values like "a|b|c|d" give 24. Fewer pieces throws on sa(i).
+        ' Each of the six 简历 fields holds four "|"-separated parts so the split yields the 24
+        ' pieces read below, e.g. six values like "a|b|c|d" give 24. Missing pieces show empty.
         Dim [resume] As String = dr.Item("简历1") & "|" & dr.Item("简历2") & "|" & dr.Item("简历3") & "|" & dr.Item("简历4") & "|" & dr.Item("简历5") & "|" & dr.Item("简历6")
         Dim s As String = [resume]
         Dim sa() As String = s.Split("|"c)
+        ReDim Preserve sa(23)
         Dim i As Integer
         For i = 0 To 23
             txtBox = e.Form.Controls("TextBox" & (i + 1))

@@ -26,26 +26,31 @@ Partial Public Module UserCode
         Dim bk As New Xls.Book(GlobalProperties.ProjectPath & "Template\高管\高管申请.xls")
         Dim i, j, k, ivPos As Integer
         Dim andlinks As Short
-        ' Each resume field needs at least four "|"-separated parts, or indexing fails before the
-        ' file is built.
-        Dim jl1() As String = GlobalProperties.Tables("数据").Current("简历1").Split("|")
+        ' Each resume field gives four "|"-separated parts; missing parts stay empty.
+        Dim jl1() As String = (GlobalProperties.Tables("数据").Current("简历1") & "").Split("|")
+        ReDim Preserve jl1(3)
         bk.Marks.Add("jl1", jl1(0) & "至" & jl1(1) & "在" & jl1(2) & "任" & jl1(3))
-        Dim jl2() As String = GlobalProperties.Tables("数据").Current("简历2").Split("|")
+        Dim jl2() As String = (GlobalProperties.Tables("数据").Current("简历2") & "").Split("|")
+        ReDim Preserve jl2(3)
         bk.Marks.Add("jl2", jl2(0) & "至" & jl2(1) & "在" & jl2(2) & "任" & jl2(3))
-        Dim jl3() As String = GlobalProperties.Tables("数据").Current("简历3").Split("|")
+        Dim jl3() As String = (GlobalProperties.Tables("数据").Current("简历3") & "").Split("|")
+        ReDim Preserve jl3(3)
         bk.Marks.Add("jl3", jl3(0) & "至" & jl3(1) & "在" & jl3(2) & "任" & jl3(3))
-        Dim jl4() As String = GlobalProperties.Tables("数据").Current("简历4").Split("|")
+        Dim jl4() As String = (GlobalProperties.Tables("数据").Current("简历4") & "").Split("|")
+        ReDim Preserve jl4(3)
         bk.Marks.Add("jl4", jl4(0) & "至" & jl4(1) & "在" & jl4(2) & "任" & jl4(3))
-        Dim jl5() As String = GlobalProperties.Tables("数据").Current("简历5").Split("|")
+        Dim jl5() As String = (GlobalProperties.Tables("数据").Current("简历5") & "").Split("|")
+        ReDim Preserve jl5(3)
         bk.Marks.Add("jl5", jl5(0) & "至" & jl5(1) & "在" & jl5(2) & "任" & jl5(3))
-        Dim jl6() As String = GlobalProperties.Tables("数据").Current("简历6").Split("|")
+        Dim jl6() As String = (GlobalProperties.Tables("数据").Current("简历6") & "").Split("|")
+        ReDim Preserve jl6(3)
         bk.Marks.Add("jl6", jl6(0) & "至" & jl6(1) & "在" & jl6(2) & "任" & jl6(3))
         Dim drb As Row = GlobalProperties.Tables("数据").Current
-        ' Joining the four member fields and splitting again must give at least 20 parts for marks
-        ' 0 to 19. The joins add three separators, so the fields together need 16 more, for
-        ' example five parts in each field.
+        ' Joining the four member fields and splitting again gives the 20 parts for marks 0 to 19,
+        ' five parts in each field; missing parts stay empty.
         Dim cyc As String = drb("成员1") & "|" & drb("成员2") & "|" & drb("成员3") & "|" & drb("成员4")
         Dim cycc() As String = cyc.Split("|"c)
+        ReDim Preserve cycc(19)
         For i = 0 To 19
             bk.Marks.Add(i, cycc(i))
         Next i

@@ -128,9 +128,11 @@ Public Class BranchFormTests
                 Dim grid = Open("申请人", "申请", form)
                 AddRow(grid, "编号", "X")
                 AddRow(grid, "编号", "X")
+                AddRow(grid, "编号", "W")
+                AddRow(grid, "编号", "V")
                 Dim number As TextBox = Box(form, "TextBox1"), other As TextBox = Box(form, "TextBox8")
                 Dim window = Application.OpenForms(form)
-                For Each typed In {"X", ""}
+                For Each typed In {"X", "W", ""}
                     number.Focus()
                     number.Text = typed
                     other.Focus()
@@ -138,10 +140,13 @@ Public Class BranchFormTests
                     Assert.Same(number, window.ActiveControl)
                     Assert.Equal("", number.Text)
                 Next
-                number.Text = "Y"
-                other.Focus()
-                Assert.Same(other, window.ActiveControl)
-                Assert.Equal(2, Messages.Count)
+                For Each typed In {"V", "Y"}
+                    number.Focus()
+                    number.Text = typed
+                    other.Focus()
+                    Assert.Same(other, window.ActiveControl)
+                    Assert.Equal(3, Messages.Count)
+                Next
             End Sub)
     End Sub
 

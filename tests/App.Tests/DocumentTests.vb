@@ -80,11 +80,11 @@ Public Class DocumentTests
         Run(Sub()
                 Go("申请人/高管业务/核准制/准入申请")
                 AddRow(GridOf("核准制数据"), "拟任人姓名", "张三", "拟任职单位", "城关社", "拟任职务", "主任", "理事会届", "三", "理事会次", "五", "社代会届", "二", "社代会次", "四",
-                       "申请日期", #3/1/2024#, "简历1", "2001|2005|城关社|会计", "成员2", "李花|女|汉族|妻子|教师")
+                       "申请日期", #3/1/2024#, "简历1", "2001|2005|城关社|会计", "成员2", "李花|女|汉族|妻子|教师", "简历6", Nothing, "成员4", Nothing)
                 Click("核准制数据", "生成申请材料")
                 Dim wb = Doc("高管申请材料", "3,4,5")
                 Dim s = wb.GetSheet("3"), r = 5
-                Assert.Equal({"2001至2005在城关社任会计", "至在任", "", "李花", "教师"}, {Cell(s, 0, 3), Cell(s, 1, 3), Cell(s, 6, 3), Cell(s, 11, 3), Cell(s, 15, 3)})
+                Assert.Equal({"2001至2005在城关社任会计", "至在任", "", "李花", "教师", "至在任", ""}, {Cell(s, 0, 3), Cell(s, 1, 3), Cell(s, 6, 3), Cell(s, 11, 3), Cell(s, 15, 3), Cell(s, 5, 3), Cell(s, 25, 3)})
                 Assert.Equal("    根据工作需要,经" & Unit & "党委办公会议提名," & Unit & "三届五次会议研究决定,聘任张三同志任城关社主任.会议应到理事    人,实到理事    人.",
                              Lines(s, r, "同意理事会本项决议的理事人数:    人"))
                 Assert.Equal("签字:", Cell(s, r + 1))
@@ -155,6 +155,7 @@ Public Class DocumentTests
     Public Sub C18_C19_ExamFormsListTheCandidatesOfTheExamDate(button As String, file As String, sheet As String)
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可受理")
+                AddRow(GridOf("受理"), "拟任人姓名", "赵六", "上报性质", "报告")
                 AddRow(GridOf("受理"), "拟任人姓名", "张三", "性别", "男", "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
                 AddRow(GridOf("受理"), "拟任人姓名", "李四", "性别", "男", "考试日期", #5/2/2024#, "使用单位简称", "甲分局")
                 AddRow(GridOf("受理"), "拟任人姓名", "王五", "性别", "女", "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
@@ -162,7 +163,7 @@ Public Class DocumentTests
                 Dim s = Doc(file, sheet, False).GetSheet(sheet)
                 Assert.Equal({"示例银行业监督管理分局", "申请单位(公章):甲分局"}, {Cell(s, 1), Cell(s, 3)})
                 Assert.Equal({"张三|男", "王五|女"}, Listed(s, 6, 1, 2))
-                Assert.Equal("[上报性质] ='核准制'", Foxtable.DataTables("数据").LoadFilter)
+                Assert.Equal({"赵六", "张三", "李四", "王五"}, Foxtable.DataTables("数据").DataRows.Select(Function(r) r("拟任人姓名")))
             End Sub)
     End Sub
 

@@ -104,7 +104,7 @@ Public Class ManagerFormTests
             End Sub)
     End Sub
 
-    ''' <summary>The entry forms show only their filing type from the last row; closing shows all again, and the 报告制 ones drop rows without 编号.</summary>
+    ''' <summary>The entry forms show only their filing type from the last row and give new rows that type; closing shows all again, and the 报告制 ones drop rows without 编号.</summary>
     <Theory>
     <InlineData("申请人", "核准制", "准入申请", "核准制数据", "核准制", 4)>
     <InlineData("初审人", "核准制", "材料初审", "初审", "核准制", 4)>
@@ -117,14 +117,14 @@ Public Class ManagerFormTests
                 Rows("上报性质", "核准制", "报告", "报告", "核准制")
                 GridOf().Position = 3
                 TypeIn(GridOf(), "编号", Nothing)
+                Foxtable.GlobalProperties.Tables("报表").Current("高管审批") = If(kind = "报告", "核准制", "报告")
+                Foxtable.Vars("daorushibie") = "ggdr"
                 Ribbon("高管业务", group, item)
                 Assert.Equal(2, GridOf(form).Count)
                 Assert.Equal(1, GridOf(form).Position)
                 Assert.All(Enumerable.Range(0, 2), Sub(i) Assert.Equal(kind, CType(GridOf(form).Item(i), DataRowView)("上报性质")))
-                If kind = "报告" Then
-                    Assert.Equal("报告", Foxtable.GlobalProperties.Tables("报表").Current("高管审批"))
-                    Assert.Equal("sjlr", Foxtable.GlobalProperties.Vars("daorushibie"))
-                End If
+                Assert.Equal(kind, Foxtable.GlobalProperties.Tables("报表").Current("高管审批"))
+                Assert.Equal("sjlr", Foxtable.GlobalProperties.Vars("daorushibie"))
                 CloseForm(form)
                 Assert.Equal(left, GridOf().Count)
             End Sub)
@@ -134,12 +134,12 @@ Public Class ManagerFormTests
     Public Sub NumberHeldTwiceOrEmptyIsRefusedAndFocusStays()
         Run(Sub()
                 Start()
-                Rows("编号", "g1", "g1")
+                Rows("编号", "g1", "g1", "g3", "g2")
                 Ribbon("高管业务", "核准制", "准入申请")
                 Dim f = Application.OpenForms("核准制数据")
                 Dim tb = Box("核准制数据", "TextBox1")
-                Assert.Equal("g1", tb.Text)
-                For Each typed In {"g1", ""}
+                Assert.Equal("g2", tb.Text)
+                For Each typed In {"g1", "g3", ""}
                     tb.Focus()
                     tb.Text = typed
                     Box("核准制数据", "TextBox18").Focus()
@@ -147,11 +147,14 @@ Public Class ManagerFormTests
                     Assert.Same(tb, f.ActiveControl)
                     Assert.Equal("", tb.Text)
                 Next
-                tb.Text = "g2"
-                Box("核准制数据", "TextBox18").Focus()
-                Assert.Equal(2, Messages.Count)
-                Assert.Equal("TextBox18", f.ActiveControl.Name)
-                Assert.Equal("g2", Cur("编号"))
+                For Each typed In {"g2", "g4"}
+                    tb.Focus()
+                    tb.Text = typed
+                    Box("核准制数据", "TextBox18").Focus()
+                    Assert.Equal(3, Messages.Count)
+                    Assert.Equal("TextBox18", f.ActiveControl.Name)
+                    Assert.Equal(typed, Cur("编号"))
+                Next
             End Sub)
     End Sub
 
@@ -248,6 +251,10 @@ Public Class ManagerFormTests
                 Assert.Equal("农民", Box("家庭成员", "TextBox20").Text)
                 Click("家庭成员", "关闭")
                 Assert.False(Shown("家庭成员"))
+                TypeIn(GridOf(), "简历6", Nothing, "成员4", Nothing)
+                Click("核准制数据", "拟任人简历")
+                Click("核准制数据", "家庭成员")
+                Assert.Equal({"j3", "", "群众", ""}, {Box("拟任人简历", "TextBox3").Text, Box("拟任人简历", "TextBox24").Text, Box("家庭成员", "TextBox4").Text, Box("家庭成员", "TextBox20").Text})
             End Sub)
     End Sub
 
@@ -355,6 +362,11 @@ Public Class ManagerFormTests
                 Assert.Equal(pass, Cur("审核结果"))
                 Dim report = Box("资质审核", "TextBox1").Text
                 Assert.Equal(tests + 1, report.Split(ChrW(10)).Count(Function(l) l.Contains(":")))
+                TypeIn(GridOf(), "拟任级别", Nothing)
+                Click("资质审核", "按钮5")
+                Assert.Equal("请注意!资质审核未能通过!", Messages.Last)
+                Assert.Contains("学    历:未能通过", Box("资质审核", "TextBox1").Text)
+                TypeIn(GridOf(), "拟任级别", "信用社")
                 TypeIn(GridOf(), failCol, failValue)
                 Click("资质审核", "按钮5")
                 Assert.Equal("请注意!资质审核未能通过!", Messages.Last)
