@@ -275,7 +275,7 @@ Partial Public Module UserCode
     Public Sub Click_c957f8dd(ByVal e As Foxtable.ControlEventArgs)    '按钮[开始更新]的Click事件代码写在本过程内
         Dim rs = Tables("数据").Current
         Dim tm As DataRow
-        tm = DataTables("机构库").Find("申请单位 = '" & rs("申请单位") & "'and 单位 = '" & rs("拟任职单位") & "'")
+        tm = DataTables("机构库").Find("申请单位 = '" & Replace(rs("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(rs("拟任职单位") & "", "'", "''") & "'")
         If tm IsNot Nothing Then
             If MessageBox.Show(tm("单位") & "上次更新时间是:" & tm("批复日期") & ",现任高管是:" & tm("拟任人姓名") & ",更新吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 If MessageBox.Show("该高管是否为该单位负责人?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
@@ -283,7 +283,7 @@ Partial Public Module UserCode
                     tm("批复日期") = rs("申请日期")
                 End If
                 Dim gm As DataRow
-                gm = DataTables("高管库").Find("申请单位 = '" & rs("申请单位") & "'and 单位 = '" & rs("拟任职单位") & "'and 拟任职务 = '" & rs("拟任职务") & "'")
+                gm = DataTables("高管库").Find("申请单位 = '" & Replace(rs("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(rs("拟任职单位") & "", "'", "''") & "'and 拟任职务 = '" & Replace(rs("拟任职务") & "", "'", "''") & "'")
                 If gm IsNot Nothing Then
                     gm("高管姓名") = rs("拟任人姓名")
                     gm("性别") = rs("性别")

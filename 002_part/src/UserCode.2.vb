@@ -120,7 +120,7 @@ Partial Public Module UserCode
     Public Sub Click_0d48d5dc(ByVal e As Foxtable.ControlEventArgs)
         Dim RiKai As New Foxtable.XLS.Book(ProjectPath & "Template\机构\业务台帐.xls")
         RiKai.Build()
-        ' The template builds every business sheet; removing these three leaves only the 终止
+        ' The template builds every business sheet; removing these three leaves only the 更名
         ' ledger. The output path is shared with the other ledger export and is overwritten.
         RiKai.Sheets.Remove("设立")
         RiKai.Sheets.Remove("更址")
@@ -269,7 +269,7 @@ Partial Public Module UserCode
     Public Sub Click_14e34e64(ByVal e As Foxtable.ControlEventArgs)
         Dim RiKai As New Foxtable.XLS.Book(ProjectPath & "Template\机构\业务台帐.xls")
         RiKai.Build()
-        ' Same template and output file as the other ledger export, but this keeps only the 更名
+        ' Same template and output file as the other ledger export, but this keeps only the 终止
         ' sheet.
         RiKai.Sheets.Remove("设立")
         RiKai.Sheets.Remove("更址")

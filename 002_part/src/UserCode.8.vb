@@ -292,7 +292,7 @@ Partial Public Module UserCode
         Dim Row As Row = GlobalProperties.Tables("数据").Current '缓存当前行对象
         ' An executive can only be recorded for a unit that already exists in 机构库 under the same
         ' 申请单位. Otherwise the user is sent to 机构设立 first.
-        Dim r As DataRow = GlobalProperties.DataTables("机构库").Find("申请单位 = '" & Row("申请单位") & "'and 单位 = '" & Row("拟任职单位") & "'")
+        Dim r As DataRow = GlobalProperties.DataTables("机构库").Find("申请单位 = '" & Replace(Row("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(Row("拟任职单位") & "", "'", "''") & "'")
         If r Is Nothing = False Then
             Dim Result As DialogResult
             Result = MessageBox.Show(r("单位") & "上次更新时间是:" & r("批复日期") & ",现任高管是:" & r("拟任人姓名") & ",更新吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
@@ -309,7 +309,7 @@ Partial Public Module UserCode
                 ' 高管库 holds one row per unit and post. An existing row is overwritten in place:
                 ' the current holder moves into the 前任 fields, and the new 批复日期 also becomes the
                 ' predecessor's leaving date.
-                Dim r1 As DataRow = GlobalProperties.DataTables("高管库").Find("申请单位 = '" & Row("申请单位") & "'and 单位 = '" & Row("拟任职单位") & "'and 拟任职务 = '" & Row("拟任职务") & "'")
+                Dim r1 As DataRow = GlobalProperties.DataTables("高管库").Find("申请单位 = '" & Replace(Row("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(Row("拟任职单位") & "", "'", "''") & "'and 拟任职务 = '" & Replace(Row("拟任职务") & "", "'", "''") & "'")
                 If r1 Is Nothing = False Then
                     r1("高管姓名") = Row("拟任人姓名")
                     r1("性别") = Row("性别")
@@ -386,7 +386,7 @@ Partial Public Module UserCode
     '地址:增加高管.Click(1)
     Public Sub Click_48ddf4f6(ByVal e As Foxtable.ControlEventArgs)
         Dim Row As Row = GlobalProperties.Tables("数据").Current '缓存当前行对象
-        Dim r As DataRow = GlobalProperties.DataTables("机构库").Find("申请单位 = '" & Row("申请单位") & "'and 单位 = '" & Row("拟任职单位") & "'")
+        Dim r As DataRow = GlobalProperties.DataTables("机构库").Find("申请单位 = '" & Replace(Row("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(Row("拟任职单位") & "", "'", "''") & "'")
         If r Is Nothing = False Then
             Dim Result As DialogResult
             Result = MessageBox.Show(r("单位") & "上次更新时间是:" & r("批复日期") & ",现任高管是:" & r("拟任人姓名") & ",更新吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
@@ -397,7 +397,7 @@ Partial Public Module UserCode
                     r("拟任人姓名") = Row("拟任人姓名")
                     r("批复日期") = Row("申请日期")
                 End If
-                Dim r1 As DataRow = GlobalProperties.DataTables("高管库").Find("申请单位 = '" & Row("申请单位") & "'and 单位 = '" & Row("拟任职单位") & "'and 拟任职务 = '" & Row("拟任职务") & "'")
+                Dim r1 As DataRow = GlobalProperties.DataTables("高管库").Find("申请单位 = '" & Replace(Row("申请单位") & "", "'", "''") & "'and 单位 = '" & Replace(Row("拟任职单位") & "", "'", "''") & "'and 拟任职务 = '" & Replace(Row("拟任职务") & "", "'", "''") & "'")
                 If r1 Is Nothing = False Then
                     r1("高管姓名") = Row("拟任人姓名")
                     r1("性别") = Row("性别")
