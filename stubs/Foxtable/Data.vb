@@ -99,10 +99,12 @@ Namespace Foxtable
         Public Sub Load(Optional wait As Boolean = True)
             Dim saved = Base.Clone()
             If File.Exists(FilePath) Then saved.ReadXml(FilePath)
+            ' A filter that does not parse throws here, before the loaded rows are dropped.
+            Dim kept = saved.Select(LoadFilter)
             Quiet += 1
             Try
                 Base.Rows.Clear()
-                For Each r In saved.Select(LoadFilter)
+                For Each r In kept
                     Base.ImportRow(r)
                 Next
                 Base.AcceptChanges()

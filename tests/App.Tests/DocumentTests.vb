@@ -156,6 +156,9 @@ Public Class DocumentTests
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可受理")
                 AddRow(GridOf("受理"), "拟任人姓名", "赵六", "上报性质", "报告")
+                AddRow(GridOf("受理"), "拟任人姓名", "钱七")
+                Assert.ThrowsAny(Of Exception)(Sub() Click("受理", button))
+                Assert.Equal(2, Foxtable.DataTables("数据").DataRows.Count())
                 AddRow(GridOf("受理"), "拟任人姓名", "张三", "性别", "男", "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
                 AddRow(GridOf("受理"), "拟任人姓名", "李四", "性别", "男", "考试日期", #5/2/2024#, "使用单位简称", "甲分局")
                 AddRow(GridOf("受理"), "拟任人姓名", "王五", "性别", "女", "考试日期", #4/2/2024#, "使用单位简称", "甲分局")
@@ -163,7 +166,7 @@ Public Class DocumentTests
                 Dim s = Doc(file, sheet, False).GetSheet(sheet)
                 Assert.Equal({"示例银行业监督管理分局", "申请单位(公章):甲分局"}, {Cell(s, 1), Cell(s, 3)})
                 Assert.Equal({"张三|男", "王五|女"}, Listed(s, 6, 1, 2))
-                Assert.Equal({"赵六", "张三", "李四", "王五"}, Foxtable.DataTables("数据").DataRows.Select(Function(r) r("拟任人姓名")))
+                Assert.Equal({"赵六", "钱七", "张三", "李四", "王五"}, Foxtable.DataTables("数据").DataRows.Select(Function(r) r("拟任人姓名")))
             End Sub)
     End Sub
 
