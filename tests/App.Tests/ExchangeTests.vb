@@ -25,7 +25,7 @@ Public Class ExchangeTests
     End Function
 
     ''' <summary>Adds an application in the grid of its export form, exports it with the form's button
-    ''' (15.vb: 数据, .pyk; 16.vb: 机构, .pyh) and gives back the database file inside.</summary>
+    ''' (上报数据导出: 数据, .pyk; 导出上报数据: 机构, .pyh) and gives back the database file inside.</summary>
     Private Shared Function Exported(table As String, ParamArray values() As Object) As String
         Dim form = If(table = "数据", "上报数据导出", "导出上报数据")
         Go(If(table = "数据", "高管业务/数据交换/", "机构业务/数据交换/") & form)

@@ -72,10 +72,10 @@ Public Module Ui
 
     Private Function ProjectSource() As String
         Dim dir = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(dir, "003_My"))
+        While Not Directory.Exists(Path.Combine(dir, "App", "Project"))
             dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
         End While
-        Return Path.Combine(dir, "003_My", "src", "Project")
+        Return Path.Combine(dir, "App", "Project")
     End Function
 
     Private Sub CopyDir(src As String, dst As String)
