@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 
-''' <summary>Issue 4, the 机构 side: the 机构 forms, 机构库 and 机构更新, used as a user does.</summary>
+''' <summary>The 机构 side: the 机构 forms, 机构库 and 机构更新, used as a user does.</summary>
 Public Class BranchFormTests
 
     ''' <summary>Starts the program as the user and opens the form from the 机构业务 tab.</summary>

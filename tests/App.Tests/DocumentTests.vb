@@ -3,7 +3,7 @@ Imports System.Text
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 
-''' <summary>Issue 5: documents from the Excel templates (CRC check, XLS.Book, sheet protection, opening).</summary>
+''' <summary>Documents from the Excel templates (CRC check, XLS.Book, sheet protection, opening).</summary>
 Public Class DocumentTests
     Implements IDisposable
 
@@ -76,7 +76,7 @@ Public Class DocumentTests
     End Function
 
     <Fact>
-    Public Sub C13_ApplicationPackFillsMarksAndThreeSheets()
+    Public Sub ApplicationPackFillsMarksAndThreeSheets()
         Run(Sub()
                 Go("申请人/高管业务/核准制/准入申请")
                 AddRow(GridOf("核准制数据"), "拟任人姓名", "张三", "拟任职单位", "城关社", "拟任职务", "主任", "理事会届", "三", "理事会次", "五", "社代会届", "二", "社代会次", "四",
@@ -94,7 +94,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub C14_AcceptanceNotice()
+    Public Sub AcceptanceNotice()
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可受理")
                 AddRow(GridOf("受理"), "拟任人姓名", "张三", "申请文号", "信联发[2024]7号", "受理日期", #5/6/2024#)
@@ -108,7 +108,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub C15_CorrectionNoticeListsTheItemsGivenThroughLateBoundExcel()
+    Public Sub CorrectionNoticeListsTheItemsGivenThroughLateBoundExcel()
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可受理")
                 AddRow(GridOf("受理"), "拟任人姓名", "张三", "申请文号", "7号", "补正通知书号", "3", "补正日期", #5/6/2024#, "补正1", "身份证复印件", "补正3", "学历证明")
@@ -124,7 +124,7 @@ Public Class DocumentTests
     <Theory>
     <InlineData("初审人/高管业务/核准制/材料初审", "初审", "生成")>
     <InlineData("许可人/高管业务/核准制/许可受理", "受理", "导出")>
-    Public Sub C16_FirstReviewWritesTheAgeAtApplication(item As String, form As String, button As String)
+    Public Sub FirstReviewWritesTheAgeAtApplication(item As String, form As String, button As String)
         Run(Sub()
                 Go(item)
                 AddRow(GridOf(form), "出生年月", "1980.05", "申请日期", #3/1/2024#)
@@ -136,7 +136,7 @@ Public Class DocumentTests
     <Theory>
     <InlineData("核准", "批复Y", "    你联社", "有关规定,经审核,核准张三" & Unit & "城关社主任的任职资格.")>
     <InlineData("不予核准", "批复N", "    你社", "对张三拟任" & Unit & "城关社主任的任职资格审核申请不予行政许可")>
-    Public Sub C17_ApprovalKeepsTheSheetOfTheDecision(result As String, sheet As String, head As String, fragment As String)
+    Public Sub ApprovalKeepsTheSheetOfTheDecision(result As String, sheet As String, head As String, fragment As String)
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可审批")
                 AddRow(GridOf("受理"), "拟任人姓名", "张三", "申请文号", "信发7号", "拟任职单位", "城关社", "拟任职务", "主任", "批复日期", #6/1/2024#, "批复结果", result)
@@ -152,7 +152,7 @@ Public Class DocumentTests
     <Theory>
     <InlineData("考试申请表", "高管考试申请表", "申请表")>
     <InlineData("成绩单导出", "高管考试成绩表", "成绩表")>
-    Public Sub C18_C19_ExamFormsListTheCandidatesOfTheExamDate(button As String, file As String, sheet As String)
+    Public Sub ExamFormsListTheCandidatesOfTheExamDate(button As String, file As String, sheet As String)
         Run(Sub()
                 Go("许可人/高管业务/核准制/许可受理")
                 AddRow(GridOf("受理"), "拟任人姓名", "赵六", "上报性质", "报告")
@@ -171,7 +171,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub D3_FilingReportAndCommitment()
+    Public Sub FilingReportAndCommitment()
         Run(Sub()
                 Go("申请人/高管业务/报告制/备案申报")
                 AddRow(GridOf("报告制数据"), "拟任人姓名", "王五", "拟任职单位", "城关社", "拟任职务", "主任", "性别", "男", "出生年月", "1975.03", "民族", "汉族", "学历", "大学本科",
@@ -191,7 +191,7 @@ Public Class DocumentTests
     <InlineData("初审人/高管业务/报告制/材料初审", "报告制初审", "材料审批", "报告制高管初审材料", "拟任人姓名")>
     <InlineData("许可人/高管业务/报告制/许可登记", "报告制备案", "Button640", "高管批复材料", "拟任人姓名")>
     <InlineData("初审人/机构业务/行政许可/材料初审", "材料初审", "初审材料", "机构初审", "拟设立机构名称")>
-    Public Sub D4_D5_E17_DocumentsOfTheCurrentRecord(item As String, form As String, button As String, file As String, col As String)
+    Public Sub DocumentsOfTheCurrentRecord(item As String, form As String, button As String, file As String, col As String)
         Run(Sub()
                 Go(item)
                 AddRow(GridOf(form), col, "城关社")
@@ -209,7 +209,7 @@ Public Class DocumentTests
     <InlineData("机构更名", "更名申请", "申请", "变更名称的请示", "拟将" & Unit & "城关社变更为" & Unit & "城北社.")>
     <InlineData("机构更址", "更址申请", "申请", "变更住所的请示", "城关社住所由甲路1号变更为乙路2号.")>
     <InlineData("机构终止", "终止申请", "申请,决议", "机构终止的请示", "其相关业务并入" & Unit & "东关社.")>
-    Public Sub E13_ApplicationLetterOfEachMatter(form As String, button As String, sheets As String, title As String, fragment As String)
+    Public Sub ApplicationLetterOfEachMatter(form As String, button As String, sheets As String, title As String, fragment As String)
         Run(Sub()
                 Go("申请人/机构业务/申请/" & form)
                 AddRow(GridOf(form), "拟设立机构名称", "城关社", "变更后名称", "城北社", "变更前住所", "甲路1号", "变更后住所", "乙路2号", "并入机构", "东关社", "申请日期", #3/1/2024#)
@@ -221,7 +221,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub E14_BranchAcceptanceListsTheMaterialsOfTheMatter()
+    Public Sub BranchAcceptanceListsTheMaterialsOfTheMatter()
         Run(Sub()
                 Go("许可人/机构业务/行政许可/许可受理")
                 AddRow(GridOf("许可受理"), "申请事项", "机构更址", "拟设立机构名称", "城关社", "申请文件编号", "信联发3号", "受理日期", #3/5/2024#)
@@ -235,7 +235,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub E15_BranchCorrectionNotice()
+    Public Sub BranchCorrectionNotice()
         Run(Sub()
                 Go("许可人/机构业务/行政许可/许可受理")
                 AddRow(GridOf("许可受理"), "拟设立机构名称", "城关社", "申请文件编号", "信联发3号", "补正通知书号", "9", "补正日期", #3/5/2024#, "补正1", "营业执照", "补正2", "章程")
@@ -249,7 +249,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub E16_BranchRefusalNoticeGivesTheReason()
+    Public Sub BranchRefusalNoticeGivesTheReason()
         Run(Sub()
                 Go("许可人/机构业务/行政许可/许可受理")
                 AddRow(GridOf("许可受理"), "拟设立机构名称", "城关社", "不予受理日期", #3/5/2024#, "不予受理号", "2", "不予受理原因", "材料不全")
@@ -266,7 +266,7 @@ Public Class DocumentTests
     <InlineData("机构更名", "更名目录", "变更名称的批复")>
     <InlineData("机构更址", "更址目录", "变更住所的批复")>
     <InlineData("机构终止", "终止目录", "机构终止的批复")>
-    Public Sub E18_ApprovalKeepsTheListOfTheMatter(matter As String, list As String, title As String)
+    Public Sub ApprovalKeepsTheListOfTheMatter(matter As String, list As String, title As String)
         Run(Sub()
                 Go("许可人/机构业务/行政许可/许可审批")
                 AddRow(GridOf("许可审批"), "申请事项", matter, "拟设立机构名称", "城关社", "批复日期", #7/1/2024#)
@@ -281,7 +281,7 @@ Public Class DocumentTests
     <InlineData("机构更名", "显示拟任人拟任高管报告", "变更名称的批复")>
     <InlineData("机构更址", "更址批复", "变更住所的批复")>
     <InlineData("机构终止", "终止批复生成", "机构终止的批复")>
-    Public Sub E18_PlainApprovalKeepsEverySheetUnprotected(form As String, button As String, title As String)
+    Public Sub PlainApprovalKeepsEverySheetUnprotected(form As String, button As String, title As String)
         Run(Sub()
                 Go("申请人/机构业务/申请/" & form)
                 AddRow(GridOf(form), "拟设立机构名称", "城关社", "批复日期", #7/1/2024#)
@@ -294,7 +294,7 @@ Public Class DocumentTests
     <Theory>
     <InlineData("高管业务", "高管库", "高管维护", "高管统计", "高管", "高管库", "高管姓名")>
     <InlineData("机构业务", "机构库", "机构表", "机构统计", "机构", "机构库", "许可证号")>
-    Public Sub G1_G2_UnitStatisticsNeedAUnitAndListItsRows(tab As String, group As String, entry As String, form As String, sheet As String, table As String, col As String)
+    Public Sub UnitStatisticsNeedAUnitAndListItsRows(tab As String, group As String, entry As String, form As String, sheet As String, table As String, col As String)
         Run(Sub()
                 Start("申请人")
                 Ribbon(tab, group, entry)
@@ -318,7 +318,7 @@ Public Class DocumentTests
     <Theory>
     <InlineData("核准制", "2024", "核准制台帐", "甲|城关社")>
     <InlineData("报告制", "2023", "报告制台帐", "丁|东关社")>
-    Public Sub G3_LedgerNeedsYearAndTypeAndListsTheApplicationsOfBoth(kind As String, year As String, sheet As String, expected As String)
+    Public Sub LedgerNeedsYearAndTypeAndListsTheApplicationsOfBoth(kind As String, year As String, sheet As String, expected As String)
         Run(Sub()
                 Go("申请人/高管业务/核准制/准入申请")
                 AddRow(GridOf("核准制数据"), "拟任人姓名", "甲", "拟任职单位", "城关社", "批复日期", #5/6/2024#)
@@ -343,7 +343,7 @@ Public Class DocumentTests
     <InlineData("更名台帐", "更名", "南关社")>
     <InlineData("Button2", "更址", "西关社")>
     <InlineData("终止台帐", "终止", "")>
-    Public Sub G4_BranchLedgerKeepsTheSheetOfItsButtonAndListsItsMatter(button As String, sheet As String, expected As String)
+    Public Sub BranchLedgerKeepsTheSheetOfItsButtonAndListsItsMatter(button As String, sheet As String, expected As String)
         Run(Sub()
                 Start("申请人")
                 For Each entry In {"机构设立|城关社", "机构设立|东关社", "机构更名|南关社", "机构更址|西关社"}
@@ -396,7 +396,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub I3_CrcButtonsStoreWhatTheTemplatesGive()
+    Public Sub CrcButtonsStoreWhatTheTemplatesGive()
         Run(Sub()
                 Go("许可人/系统管理/系统/xt")
                 Dim values = Function() {"高管文件", "机构文件"}.SelectMany(Function(n) Foxtable.DataTables(n).DataCols.Select(Function(c) n & "." & c.Name & "=" & Foxtable.Tables(n).Current(c.Name))).ToList()
@@ -417,7 +417,7 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
-    Public Sub B4_HelpButtonsOpenTheRulesFolderAndTheManual()
+    Public Sub HelpButtonsOpenTheRulesFolderAndTheManual()
         Run(Sub()
                 Start("申请人")
                 Ribbon("系统管理", "帮助", "法规")

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Security.Cryptography
 
-''' <summary>Issue 6: encrypted export and import of applications and libraries, 机构更新 files, backup and restore.</summary>
+''' <summary>Encrypted export and import of applications and libraries, 机构更新 files, backup and restore.</summary>
 Public Class ExchangeTests
     ' The key strings exactly as the handlers write them.
     Private Const Literal = "foxggad"

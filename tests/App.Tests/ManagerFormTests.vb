@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Issue 4: the 高管 (数据) forms, and the ribbon's tabs and form buttons.</summary>
+''' <summary>The 高管 (数据) forms, and the ribbon's tabs and form buttons.</summary>
 Public Class ManagerFormTests
     Private Const None15 = "无无无无无无无无无无无无无无无"
     Private Const Qualified18 = "是是是是是是是是否否否否否否否否否否"

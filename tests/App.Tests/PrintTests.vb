@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports System.IO
 Imports C1.C1Preview
 
-''' <summary>Issue 7: print preview of the scanned certificates (C20, E19).</summary>
+''' <summary>Print preview of the scanned certificates.</summary>
 Public Class PrintTests
 
     ''' <summary>Clicks the print button with the row's file missing, then stored (a 37 px wide image) under

@@ -1,4 +1,4 @@
-''' <summary>Issue 2: the start, the roles on the ribbon and the users dialog.</summary>
+''' <summary>The start, the roles on the ribbon and the users dialog.</summary>
 Public Class StartTests
 
     Private Shared Function Greyed() As String()

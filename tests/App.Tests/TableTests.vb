@@ -1,4 +1,4 @@
-''' <summary>Issue 3: tables, rows and the table events of parts 001, 005, 006 and 007.</summary>
+''' <summary>Tables, rows and the table events (UserCode.TableEvents.*.vb).</summary>
 Public Class TableTests
 
     Private Shared ReadOnly YY As String = Format(Today, "yy")
