@@ -25,7 +25,7 @@ Partial Public Module UserCode
         End If
         Dim bk As New Xls.Book(GlobalProperties.ProjectPath & "Template\高管\高管申请.xls")
         Dim i, j, k, ivPos As Integer
-        Dim andlinks As Short
+        Dim rowIndex As Short
         ' Each resume field gives four "|"-separated parts; missing parts stay empty.
         Dim jl1() As String = (GlobalProperties.Tables("数据").Current("简历1") & "").Split("|")
         ReDim Preserve jl1(3)
@@ -55,7 +55,7 @@ Partial Public Module UserCode
             bk.Marks.Add(i, cycc(i))
         Next i
         'sheet3(理事会)
-        andlinks = 4
+        rowIndex = 4
         Dim sheet30 As Xls.Sheet = bk.Sheets("3")
         Dim strs As String = "    根据工作需要,经" & drb("申请单位") & "党委办公会议提名," & drb("申请单位") & drb("理事会届") & "届" & drb("理事会次") & "次会议研究决定,聘任" & drb("拟任人姓名") & "同志任" & drb("拟任职单位") & drb("拟任职务") & ".会议应到理事    人,实到理事    人."
         Dim ch As Byte() = System.Text.Encoding.Default.GetBytes(strs.ToCharArray)
@@ -66,11 +66,11 @@ Partial Public Module UserCode
             ' double-byte code page each Chinese character counts as two bytes, so one row holds
             ' at most 29 of them.
             If System.Text.Encoding.Default.GetBytes(strs).Length <= 58 Then
-                andlinks = andlinks + 1
-                sheet30(andlinks, 1).Value = strs
+                rowIndex = rowIndex + 1
+                sheet30(rowIndex, 1).Value = strs
                 Exit Do
             Else
-                andlinks = andlinks + 1
+                rowIndex = rowIndex + 1
                 sp = New String(System.Text.Encoding.Default.GetChars(ch, 0, 58))
                 ' Cutting at 58 bytes can split a double-byte character, so the decoded piece then
                 ' ends in a character the text does not contain and is not found; the retry at 57
@@ -78,15 +78,15 @@ Partial Public Module UserCode
                 If strs.IndexOf(sp) = -1 Then
                     sp = New String(System.Text.Encoding.Default.GetChars(ch, 0, 57))
                 End If
-                sheet30(andlinks, 1).Value = sp
+                sheet30(rowIndex, 1).Value = sp
                 ' Every occurrence of the piece is removed, not just the first one.
                 strs = strs.Replace(sp, "")
                 ' The byte array must be rebuilt from the shortened text, or the next cut would be
                 ' taken from the old bytes.
                 ch = System.Text.Encoding.Default.GetBytes(strs.ToCharArray)
                 If System.Text.Encoding.Default.GetBytes(strs).Length <= 58 Then
-                    andlinks = andlinks + 1
-                    sheet30(andlinks, 1).Value = strs
+                    rowIndex = rowIndex + 1
+                    sheet30(rowIndex, 1).Value = strs
                     Exit Do
                 End If
             End If
@@ -99,36 +99,36 @@ Partial Public Module UserCode
         Loop
         ' The labels keep fixed offsets from the last text row, leaving blank rows for signatures.
         ' If the text ends on row 7, they land on rows 8, 9, 13, 14, 18 and 19.
-        sheet30(andlinks + 1, 1).Value = "同意理事会本项决议的理事人数:    人"
-        sheet30(andlinks + 2, 1).Value = "签字:"
-        sheet30(andlinks + 6, 1).Value = "不同意理事会本项决议的理事人数:    人"
-        sheet30(andlinks + 7, 1).Value = "签字:"
-        sheet30(andlinks + 11, 1).Value = "对理事会本项决议弃权的理事人数:    人"
-        sheet30(andlinks + 12, 1).Value = "签字:"
+        sheet30(rowIndex + 1, 1).Value = "同意理事会本项决议的理事人数:    人"
+        sheet30(rowIndex + 2, 1).Value = "签字:"
+        sheet30(rowIndex + 6, 1).Value = "不同意理事会本项决议的理事人数:    人"
+        sheet30(rowIndex + 7, 1).Value = "签字:"
+        sheet30(rowIndex + 11, 1).Value = "对理事会本项决议弃权的理事人数:    人"
+        sheet30(rowIndex + 12, 1).Value = "签字:"
         'sheet4(社院代表大会选举)
         Dim sheet40 As Xls.Sheet = bk.Sheets("4")
-        andlinks = 4
+        rowIndex = 4
         Dim str33 As String = "    根据工作需要," & drb("申请单位") & "党委办公会议提名," & drb("申请单位") & "第" & drb("理事会届") & "届理事会第" & drb("理事会次") & "次会议研究决定,选举" & drb("拟任人姓名") & "同志任" & drb("拟任职单位") & drb("拟任职务") & ".会议应到社员代表    人,实到社员代表    人."
         Dim che As Byte() = System.Text.Encoding.Default.GetBytes(str33.ToCharArray)
         Dim spp As String
         k = 0
         Do
             If System.Text.Encoding.Default.GetBytes(str33).Length <= 58 Then
-                andlinks = andlinks + 1
-                sheet40(andlinks, 1).Value = str33
+                rowIndex = rowIndex + 1
+                sheet40(rowIndex, 1).Value = str33
                 Exit Do
             Else
-                andlinks = andlinks + 1
+                rowIndex = rowIndex + 1
                 spp = New String(System.Text.Encoding.Default.GetChars(che, 0, 58))
                 If str33.IndexOf(spp) = -1 Then
                     spp = New String(System.Text.Encoding.Default.GetChars(che, 0, 57))
                 End If
-                sheet40(andlinks, 1).Value = spp
+                sheet40(rowIndex, 1).Value = spp
                 str33 = str33.Replace(spp, "")
                 che = System.Text.Encoding.Default.GetBytes(str33.ToCharArray)
                 If System.Text.Encoding.Default.GetBytes(str33).Length <= 58 Then
-                    andlinks = andlinks + 1
-                    sheet40(andlinks, 1).Value = str33
+                    rowIndex = rowIndex + 1
+                    sheet40(rowIndex, 1).Value = str33
                     Exit Do
                 End If
             End If
@@ -137,38 +137,38 @@ Partial Public Module UserCode
                 Exit Do
             End If
         Loop
-        sheet40(andlinks + 1, 1).Value = "同意社员代表大会本项决议的社员代表人数:    人"
-        sheet40(andlinks + 2, 1).Value = "签字:"
-        sheet40(andlinks + 6, 1).Value = "不同意社员代表大会本项决议的社员代表人数:    人"
-        sheet40(andlinks + 7, 1).Value = "签字:"
-        sheet40(andlinks + 11, 1).Value = "对社员代表大会本项决议弃权的社员代表人数:    人"
-        sheet40(andlinks + 12, 1).Value = "签字:"
+        sheet40(rowIndex + 1, 1).Value = "同意社员代表大会本项决议的社员代表人数:    人"
+        sheet40(rowIndex + 2, 1).Value = "签字:"
+        sheet40(rowIndex + 6, 1).Value = "不同意社员代表大会本项决议的社员代表人数:    人"
+        sheet40(rowIndex + 7, 1).Value = "签字:"
+        sheet40(rowIndex + 11, 1).Value = "对社员代表大会本项决议弃权的社员代表人数:    人"
+        sheet40(rowIndex + 12, 1).Value = "签字:"
         'sheet5(承诺函)
         Dim sheet50 As Xls.Sheet = bk.Sheets("5")
         ' Text on the commitment sheet starts on row 3, since the counter is raised before each
         ' write.
-        andlinks = 2
+        rowIndex = 2
         Dim str44 As String = "    本人经" & drb("申请单位") & drb("社代会届") & "届" & drb("社代会次") & "次社员代表大会议审议并履行法定程序,成为" & drb("申请单位") & drb("拟任职单位") & drb("拟任职务") & "拟任人选.现依据国家法律,法规和农村信用社章程规定,作出如下承诺:"
         Dim cha As Byte() = System.Text.Encoding.Default.GetBytes(str44.ToCharArray)
         Dim spa As String
         j = 0
         Do
             If System.Text.Encoding.Default.GetBytes(str44).Length <= 58 Then
-                andlinks = andlinks + 1
-                sheet50(andlinks, 1).Value = str44
+                rowIndex = rowIndex + 1
+                sheet50(rowIndex, 1).Value = str44
                 Exit Do
             Else
-                andlinks = andlinks + 1
+                rowIndex = rowIndex + 1
                 spa = New String(System.Text.Encoding.Default.GetChars(cha, 0, 58))
                 If str44.IndexOf(spa) = -1 Then
                     spa = New String(System.Text.Encoding.Default.GetChars(cha, 0, 57))
                 End If
-                sheet50(andlinks, 1).Value = spa
+                sheet50(rowIndex, 1).Value = spa
                 str44 = str44.Replace(spa, "")
                 cha = System.Text.Encoding.Default.GetBytes(str44.ToCharArray)
                 If System.Text.Encoding.Default.GetBytes(str44).Length <= 58 Then
-                    andlinks = andlinks + 1
-                    sheet50(andlinks, 1).Value = str44
+                    rowIndex = rowIndex + 1
+                    sheet50(rowIndex, 1).Value = str44
                     Exit Do
                 End If
             End If
@@ -183,21 +183,21 @@ Partial Public Module UserCode
         k = 0
         Do
             If System.Text.Encoding.Default.GetBytes(str55).Length <= 58 Then
-                andlinks = andlinks + 1
-                sheet50(andlinks, 1).Value = str55
+                rowIndex = rowIndex + 1
+                sheet50(rowIndex, 1).Value = str55
                 Exit Do
             Else
-                andlinks = andlinks + 1
+                rowIndex = rowIndex + 1
                 spc = New String(System.Text.Encoding.Default.GetChars(chc, 0, 58))
                 If str55.IndexOf(spc) = -1 Then
                     spc = New String(System.Text.Encoding.Default.GetChars(chc, 0, 57))
                 End If
-                sheet50(andlinks, 1).Value = spc
+                sheet50(rowIndex, 1).Value = spc
                 str55 = str55.Replace(spc, "")
                 chc = System.Text.Encoding.Default.GetBytes(str55.ToCharArray)
                 If System.Text.Encoding.Default.GetBytes(str55).Length <= 58 Then
-                    andlinks = andlinks + 1
-                    sheet50(andlinks, 1).Value = str55
+                    rowIndex = rowIndex + 1
+                    sheet50(rowIndex, 1).Value = str55
                     Exit Do
                 End If
             End If
@@ -206,34 +206,34 @@ Partial Public Module UserCode
                 Exit Do
             End If
         Loop
-        andlinks = andlinks + 1
-        sheet50(andlinks, 1).Value = "    二,本人无数额较大且到期未偿还债务."
-        andlinks = andlinks + 1
+        rowIndex = rowIndex + 1
+        sheet50(rowIndex, 1).Value = "    二,本人无数额较大且到期未偿还债务."
+        rowIndex = rowIndex + 1
         ' Item three is split by hand into two rows instead of going through the wrapping loop.
-        sheet50(andlinks, 1).Value = "    三,本人无违法违纪行为,不良记录和其他不适宜担任农村信用"
-        andlinks = andlinks + 1
-        sheet50(andlinks, 1).Value = "社高级管理人员的行为."
+        sheet50(rowIndex, 1).Value = "    三,本人无违法违纪行为,不良记录和其他不适宜担任农村信用"
+        rowIndex = rowIndex + 1
+        sheet50(rowIndex, 1).Value = "社高级管理人员的行为."
         Dim str66 As String = "    四,本人承诺向" & drb("申请单位") & "披露的有关本人个人资料全部真实,完整且不存在虚假或重大遗漏,否则将承担相应的法律责任."
         Dim chd As Byte() = System.Text.Encoding.Default.GetBytes(str66.ToCharArray)
         Dim spd As String
         ivPos = 0
         Do
             If System.Text.Encoding.Default.GetBytes(str66).Length <= 58 Then
-                andlinks = andlinks + 1
-                sheet50(andlinks, 1).Value = str66
+                rowIndex = rowIndex + 1
+                sheet50(rowIndex, 1).Value = str66
                 Exit Do
             Else
-                andlinks = andlinks + 1
+                rowIndex = rowIndex + 1
                 spd = New String(System.Text.Encoding.Default.GetChars(chd, 0, 58))
                 If str66.IndexOf(spd) = -1 Then
                     spd = New String(System.Text.Encoding.Default.GetChars(chd, 0, 57))
                 End If
-                sheet50(andlinks, 1).Value = spd
+                sheet50(rowIndex, 1).Value = spd
                 str66 = str66.Replace(spd, "")
                 chd = System.Text.Encoding.Default.GetBytes(str66.ToCharArray)
                 If System.Text.Encoding.Default.GetBytes(str66).Length <= 58 Then
-                    andlinks = andlinks + 1
-                    sheet50(andlinks, 1).Value = str66
+                    rowIndex = rowIndex + 1
+                    sheet50(rowIndex, 1).Value = str66
                     Exit Do
                 End If
             End If
@@ -248,21 +248,21 @@ Partial Public Module UserCode
         j = 0
         Do
             If System.Text.Encoding.Default.GetBytes(str77).Length <= 58 Then
-                andlinks = andlinks + 1
-                sheet50(andlinks, 1).Value = str77
+                rowIndex = rowIndex + 1
+                sheet50(rowIndex, 1).Value = str77
                 Exit Do
             Else
-                andlinks = andlinks + 1
+                rowIndex = rowIndex + 1
                 spe = New String(System.Text.Encoding.Default.GetChars(che2, 0, 58))
                 If str77.IndexOf(spe) = -1 Then
                     spe = New String(System.Text.Encoding.Default.GetChars(che2, 0, 57))
                 End If
-                sheet50(andlinks, 1).Value = spe
+                sheet50(rowIndex, 1).Value = spe
                 str77 = str77.Replace(spe, "")
                 che2 = System.Text.Encoding.Default.GetBytes(str77.ToCharArray)
                 If System.Text.Encoding.Default.GetBytes(str77).Length <= 58 Then
-                    andlinks = andlinks + 1
-                    sheet50(andlinks, 1).Value = str77
+                    rowIndex = rowIndex + 1
+                    sheet50(rowIndex, 1).Value = str77
                     Exit Do
                 End If
             End If
@@ -271,9 +271,9 @@ Partial Public Module UserCode
                 Exit Do
             End If
         Loop
-        sheet50(andlinks + 2, 1).Value = "                         承诺人签字:"
+        sheet50(rowIndex + 2, 1).Value = "                         承诺人签字:"
         ' M and d give month and day without leading zeros.
-        sheet50(andlinks + 4, 1).Value = "                          " & Format(drb("申请日期"), "yyyy年M月d日")
+        sheet50(rowIndex + 4, 1).Value = "                          " & Format(drb("申请日期"), "yyyy年M月d日")
         ' Build merges the marks added above into the template before the file is saved.
         bk.Build()
         ' Each run writes to the same result file, replacing the previous output.

@@ -118,14 +118,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_0d48d5dc(ByVal e As Foxtable.ControlEventArgs)
-        Dim RiKai As New Foxtable.XLS.Book(ProjectPath & "Template\机构\业务台帐.xls")
-        RiKai.Build()
+        Dim book As New Foxtable.XLS.Book(ProjectPath & "Template\机构\业务台帐.xls")
+        book.Build()
         ' The template builds every business sheet; removing these three leaves only the 更名
         ' ledger. The output path is shared with the other ledger export and is overwritten.
-        RiKai.Sheets.Remove("设立")
-        RiKai.Sheets.Remove("更址")
-        RiKai.Sheets.Remove("终止")
-        RiKai.Save(ProjectPath & "Results\机构业务台帐.xls")
+        book.Sheets.Remove("设立")
+        book.Sheets.Remove("更址")
+        book.Sheets.Remove("终止")
+        book.Save(ProjectPath & "Results\机构业务台帐.xls")
         Dim OpenExcel As New Process
         OpenExcel.File = ProjectPath & "Results\机构业务台帐.xls"
         OpenExcel.Start()
@@ -167,13 +167,13 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Validating_10da0049(ByVal e As Foxtable.ControlEventArgs)
-        Dim R As New Foxtable.SQLCommand
+        Dim cmd As New Foxtable.SQLCommand
         ' Doubling single quotes keeps the entered value inside the SQL string literal.
-        R.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(CStr(e.Sender.Value), "'", "''") & "'"
-        Dim T As String = R.ExecuteScalar()
+        cmd.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(CStr(e.Sender.Value), "'", "''") & "'"
+        Dim count As String = cmd.ExecuteScalar()
         ' The entry is rejected when another stored row has this number (the current row holds it
         ' only when it is unchanged), or when the value is empty.
-        If T > 1 Or (T = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
+        If count > 1 Or (count = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True
@@ -267,14 +267,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_14e34e64(ByVal e As Foxtable.ControlEventArgs)
-        Dim RiKai As New Foxtable.XLS.Book(ProjectPath & "Template\机构\业务台帐.xls")
-        RiKai.Build()
+        Dim book As New Foxtable.XLS.Book(ProjectPath & "Template\机构\业务台帐.xls")
+        book.Build()
         ' Same template and output file as the other ledger export, but this keeps only the 终止
         ' sheet.
-        RiKai.Sheets.Remove("设立")
-        RiKai.Sheets.Remove("更址")
-        RiKai.Sheets.Remove("更名")
-        RiKai.Save(ProjectPath & "Results\机构业务台帐.xls")
+        book.Sheets.Remove("设立")
+        book.Sheets.Remove("更址")
+        book.Sheets.Remove("更名")
+        book.Save(ProjectPath & "Results\机构业务台帐.xls")
         Dim OpenExcel As New Process
         OpenExcel.File = ProjectPath & "Results\机构业务台帐.xls"
         OpenExcel.Start()

@@ -44,7 +44,7 @@ Partial Public Module UserCode
         ' The letter's rows 1–3 are filled directly below, so its body starts at row 4.
         Dim rowNum As Int16 = 3
 
-        Dim str23, str3, str4, str5 As String
+        Dim str23, str3 As String
 
         '填充文件1
 

@@ -35,13 +35,13 @@ sheet_2(row_num,1).Value=str
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by,0,58))
-If str.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by,0,58))
+If str.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by,0,57))
 End If
-sheet_2(row_num,1).Value=aa
-str=str.Replace(aa,"")
+sheet_2(row_num,1).Value=piece
+str=str.Replace(piece,"")
 by=System.Text.Encoding.Default.GetBytes(str.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str).Length<=58 Then
 row_num=row_num+1
@@ -61,11 +61,11 @@ sheet_2(row_num+7,1).Value="    特此公告"
 sheet_2(row_num+9,1).Value="                    " & row("申请单位")
 sheet_2(row_num+10,1).Value="                        " & Format(row("批复日期"),"yyyy年M月d日")
 row_num=3
-Dim sheet_jieguan As Foxtable.XLS.Sheet
-sheet_jieguan=Book.Sheets("文件")
-sheet_jieguan(1,1).Value=row("使用单位")
-sheet_jieguan(2,1).Value="关于"& row("申请单位")&row("拟设立机构名称")&"开业的批复"
-sheet_jieguan(3,1).Value=row("申请单位")&":"
+Dim sheet As Foxtable.XLS.Sheet
+sheet=Book.Sheets("文件")
+sheet(1,1).Value=row("使用单位")
+sheet(2,1).Value="关于"& row("申请单位")&row("拟设立机构名称")&"开业的批复"
+sheet(3,1).Value=row("申请单位")&":"
 Dim str_1 As String
 Dim str_3 As String
 Dim str_2 As String
@@ -80,21 +80,21 @@ by_1=System.Text.Encoding.Default.GetBytes(str_1.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_1).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_1
+sheet(row_num,1).Value=str_1
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_1,0,58))
-If str_1.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_1,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_1,0,58))
+If str_1.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_1,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_1=str_1.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_1=str_1.Replace(piece,"")
 by_1=System.Text.Encoding.Default.GetBytes(str_1.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_1).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_1
+sheet(row_num,1).Value=str_1
 Exit For
 Else
 End If
@@ -107,21 +107,21 @@ by_2=System.Text.Encoding.Default.GetBytes(str_2.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_2).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_2
+sheet(row_num,1).Value=str_2
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_2,0,58))
-If str_2.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_2,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_2,0,58))
+If str_2.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_2,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_2=str_2.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_2=str_2.Replace(piece,"")
 by_2=System.Text.Encoding.Default.GetBytes(str_2.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_2).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_2
+sheet(row_num,1).Value=str_2
 Exit For
 Else
 End If
@@ -135,21 +135,21 @@ by_3=System.Text.Encoding.Default.GetBytes(str_3.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_3).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_3
+sheet(row_num,1).Value=str_3
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_3,0,58))
-If str_3.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_3,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_3,0,58))
+If str_3.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_3,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_3=str_3.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_3=str_3.Replace(piece,"")
 by_3=System.Text.Encoding.Default.GetBytes(str_3.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_3).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_3
+sheet(row_num,1).Value=str_3
 Exit For
 Else
 End If
@@ -162,21 +162,21 @@ by_4=System.Text.Encoding.Default.GetBytes(str_4.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_4).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_4
+sheet(row_num,1).Value=str_4
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_4,0,58))
-If str_4.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_4,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_4,0,58))
+If str_4.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_4,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_4=str_4.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_4=str_4.Replace(piece,"")
 by_4=System.Text.Encoding.Default.GetBytes(str_4.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_4).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_4
+sheet(row_num,1).Value=str_4
 Exit For
 Else
 End If
@@ -192,21 +192,21 @@ by_5=System.Text.Encoding.Default.GetBytes(str_5.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_5).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_5
+sheet(row_num,1).Value=str_5
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_5,0,58))
-If str_5.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_5,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_5,0,58))
+If str_5.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_5,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_5=str_5.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_5=str_5.Replace(piece,"")
 by_5=System.Text.Encoding.Default.GetBytes(str_5.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_5).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_5
+sheet(row_num,1).Value=str_5
 Exit For
 Else
 End If
@@ -220,21 +220,21 @@ by_6=System.Text.Encoding.Default.GetBytes(str_6.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_6).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_6
+sheet(row_num,1).Value=str_6
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_6,0,58))
-If str_6.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_6,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_6,0,58))
+If str_6.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_6,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_6=str_6.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_6=str_6.Replace(piece,"")
 by_6=System.Text.Encoding.Default.GetBytes(str_6.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_6).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_6
+sheet(row_num,1).Value=str_6
 Exit For
 Else
 End If
@@ -250,21 +250,21 @@ by_7=System.Text.Encoding.Default.GetBytes(str_7.ToCharArray)
 For i As Integer=0 To 10000
 If System.Text.Encoding.Default.GetBytes(str_7).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_7
+sheet(row_num,1).Value=str_7
 Exit For
 Else
 row_num=row_num+1
-Dim aa As String
-aa=New String(System.Text.Encoding.Default.GetChars(by_7,0,58))
-If str_7.IndexOf(aa)=-1 Then
-aa=New String(System.Text.Encoding.Default.GetChars(by_7,0,57))
+Dim piece As String
+piece=New String(System.Text.Encoding.Default.GetChars(by_7,0,58))
+If str_7.IndexOf(piece)=-1 Then
+piece=New String(System.Text.Encoding.Default.GetChars(by_7,0,57))
 End If
-sheet_jieguan(row_num,1).Value=aa
-str_7=str_7.Replace(aa,"")
+sheet(row_num,1).Value=piece
+str_7=str_7.Replace(piece,"")
 by_7=System.Text.Encoding.Default.GetBytes(str_7.ToCharArray)
 If System.Text.Encoding.Default.GetBytes(str_7).Length<=58 Then
 row_num=row_num+1
-sheet_jieguan(row_num,1).Value=str_7
+sheet(row_num,1).Value=str_7
 Exit For
 Else
 End If
@@ -272,8 +272,8 @@ End If
 Next
 '================================================================================
 '================================================================================
-sheet_jieguan(row_num+1,1).Value="    此复."
-sheet_jieguan(row_num+3,1).Value="                        " & Format(row("批复日期"),"yyyy年M月d日")
+sheet(row_num+1,1).Value="    此复."
+sheet(row_num+3,1).Value="                        " & Format(row("批复日期"),"yyyy年M月d日")
 Book.Build()
 Book.Sheets.Remove("更名目录")
 Book.Sheets.Remove("更址目录")

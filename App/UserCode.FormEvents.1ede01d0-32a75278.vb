@@ -105,7 +105,7 @@ Partial Public Module UserCode
     Sub Enter_20846514(ByVal e as Foxtable.ControlEventArgs)
         ' The list is rebuilt each time the control is entered, so changes made to 设置 show up
         ' without reopening the form.
-        Dim cb As Foxtable.WinForm.ComboBox = CType(GlobalProperties.Forms("家庭成员").Controls("textBox4"), Foxtable.WinForm.ComboBox)
+        Dim cb As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("家庭成员").Controls("textBox4")
         cb.ComboList = GlobalProperties.DataTables("设置").GetComboListString("政治面貌", "", "")
     End Sub
 
@@ -127,8 +127,8 @@ Partial Public Module UserCode
             MessageBox.Show("编号不能为空!", "提示")
         Else
 
-            Dim dlg As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox8"), Foxtable.WinForm.TextBox)
-            If dlg.Value = Nothing Then
+            Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox8")
+            If tb.Value = Nothing Then
                 MessageBox.Show("请输入查询条件!")
                 Exit Sub
             End If
@@ -140,7 +140,7 @@ Partial Public Module UserCode
 
                 ' The search starts after the selected row, so repeated clicks move on to the next
                 ' match.
-                Pos = .Find(dlg.Value, .RowSel + 1, "编号", False, False, True)
+                Pos = .Find(tb.Value, .RowSel + 1, "编号", False, False, True)
 
                 If Pos > -1 Then
                     .Position = Pos
@@ -160,8 +160,8 @@ Partial Public Module UserCode
         If r("编号") = Nothing Then
             MessageBox.Show("编号不能为空!", "提示")
         Else
-            Dim dlg As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox8"), Foxtable.WinForm.TextBox)
-            If dlg.Value = Nothing Then
+            Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox8")
+            If tb.Value = Nothing Then
                 MessageBox.Show("请输入查询条件!")
                 Exit Sub
             End If
@@ -169,7 +169,7 @@ Partial Public Module UserCode
             Dim Pos As Integer
             With GlobalProperties.CurrentTable
 
-                Pos = .Find(dlg.Value, .RowSel + 1, "申请单位", False, False, True)
+                Pos = .Find(tb.Value, .RowSel + 1, "申请单位", False, False, True)
 
                 If Pos > -1 Then
                     .Position = Pos
@@ -211,7 +211,7 @@ Partial Public Module UserCode
         ' stored as "a||c|", so positions stay fixed.
         r("简历1") = Nothing
         For i As Integer = 0 To 3
-            Dim t As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox" & (i + 1).ToString), Foxtable.WinForm.TextBox)
+            Dim t As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox" & (i + 1))
             If i = 0 Then
                 r("简历1") = t.Value
             Else
@@ -222,7 +222,7 @@ Partial Public Module UserCode
 
         r("简历2") = Nothing
         For i As Integer = 4 To 7
-            Dim t As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox" & (i + 1).ToString), Foxtable.WinForm.TextBox)
+            Dim t As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox" & (i + 1))
             If i = 4 Then
                 r("简历2") = t.Value
             Else
@@ -233,7 +233,7 @@ Partial Public Module UserCode
 
         r("简历3") = Nothing
         For i As Integer = 8 To 11
-            Dim t As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox" & (i + 1).ToString), Foxtable.WinForm.TextBox)
+            Dim t As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox" & (i + 1))
             If i = 8 Then
                 r("简历3") = t.Value
             Else
@@ -244,7 +244,7 @@ Partial Public Module UserCode
 
         r("简历4") = Nothing
         For i As Integer = 12 To 15
-            Dim t As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox" & (i + 1).ToString), Foxtable.WinForm.TextBox)
+            Dim t As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox" & (i + 1))
             If i = 12 Then
                 r("简历4") = t.Value
             Else
@@ -255,7 +255,7 @@ Partial Public Module UserCode
 
         r("简历5") = Nothing
         For i As Integer = 16 To 19
-            Dim t As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox" & (i + 1).ToString), Foxtable.WinForm.TextBox)
+            Dim t As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox" & (i + 1))
             If i = 16 Then
                 r("简历5") = t.Value
             Else
@@ -266,7 +266,7 @@ Partial Public Module UserCode
 
         r("简历6") = Nothing
         For i As Integer = 20 To 23
-            Dim t As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox" & (i + 1).ToString), Foxtable.WinForm.TextBox)
+            Dim t As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox" & (i + 1))
             If i = 20 Then
                 r("简历6") = t.Value
             Else
@@ -280,8 +280,8 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_29355e54(ByVal e as Foxtable.ControlEventArgs)
-        Dim dlg As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox18"), Foxtable.WinForm.TextBox)
-        If dlg.Value = Nothing Then
+        Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox18")
+        If tb.Value = Nothing Then
             MessageBox.Show("请输入查询条件!")
             Exit Sub
         End If
@@ -289,7 +289,7 @@ Partial Public Module UserCode
         Dim Pos As Integer
         With GlobalProperties.CurrentTable
 
-            Pos = .Find(dlg.Value, .RowSel + 1, "拟任人姓名", False, False, True)
+            Pos = .Find(tb.Value, .RowSel + 1, "拟任人姓名", False, False, True)
 
             If Pos > -1 Then
                 .Position = Pos
@@ -305,16 +305,16 @@ Partial Public Module UserCode
     End Sub
 
     Sub Enter_29cba503(ByVal e as Foxtable.ControlEventArgs)
-        Dim cb As Foxtable.WinForm.ComboBox = CType(GlobalProperties.Forms("核准制数据").Controls("ComboBox5"), Foxtable.WinForm.ComboBox)
+        Dim cb As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("核准制数据").Controls("ComboBox5")
         cb.ComboList = GlobalProperties.DataTables("设置").GetComboListString("政治面貌", "", "")
     End Sub
 
     Sub Click_2a788945(ByVal e as Foxtable.ControlEventArgs)
 
         Dim t1, t2, t3 As Foxtable.WinForm.TextBox
-        t1 = CType(e.Form.Controls("TextBox1"), Foxtable.WinForm.TextBox)
-        t2 = CType(e.Form.Controls("TextBox2"), Foxtable.WinForm.TextBox)
-        t3 = CType(e.Form.Controls("TextBox3"), Foxtable.WinForm.TextBox)
+        t1 = e.Form.Controls("TextBox1")
+        t2 = e.Form.Controls("TextBox2")
+        t3 = e.Form.Controls("TextBox3")
 
         Dim r As Row = GlobalProperties.Tables("数据").Current
 
@@ -347,8 +347,8 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_2c0ee289(ByVal e as Foxtable.ControlEventArgs)
-        Dim dlg As Foxtable.WinForm.TextBox = CType(e.Form.Controls("TextBox18"), Foxtable.WinForm.TextBox)
-        If dlg.Value = Nothing Then
+        Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox18")
+        If tb.Value = Nothing Then
             MessageBox.Show("请输入查询条件!")
             Exit Sub
         End If
@@ -356,7 +356,7 @@ Partial Public Module UserCode
         Dim Pos As Integer
         With GlobalProperties.Tables("高管库")
 
-            Pos = .Find(dlg.Value, .RowSel + 1, "高管姓名", False, False, True)
+            Pos = .Find(tb.Value, .RowSel + 1, "高管姓名", False, False, True)
 
             If Pos > -1 Then
                 .Position = Pos
@@ -393,12 +393,12 @@ Partial Public Module UserCode
             ' That file is deleted once the merge has read it.
             EncryptFunction.DecryptFile(dlg.FileName, GlobalProperties.ProjectPath & "Template\mdb.mdb", "foxggad")
 
-            Dim mege As New Merger
+            Dim m As New Merger
 
-            mege.SourcePath = GlobalProperties.ProjectPath & "Template\mdb.mdb"
-            mege.SourceTableName = "机构库"
-            mege.DataTableName = "机构库初录"
-            mege.Merge()
+            m.SourcePath = GlobalProperties.ProjectPath & "Template\mdb.mdb"
+            m.SourceTableName = "机构库"
+            m.DataTableName = "机构库初录"
+            m.Merge()
 
             If GlobalProperties.FileSys.FileExists(GlobalProperties.ProjectPath & "Template\mdb.mdb") Then
                 GlobalProperties.FileSys.DeleteFile(GlobalProperties.ProjectPath & "Template\mdb.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)

@@ -342,8 +342,7 @@ Partial Public Module UserCode
         ' Each of the six 简历 fields holds four "|"-separated parts so the split yields the 24
         ' pieces read below, e.g. six values like "a|b|c|d" give 24. Missing pieces show empty.
         Dim [resume] As String = dr.Item("简历1") & "|" & dr.Item("简历2") & "|" & dr.Item("简历3") & "|" & dr.Item("简历4") & "|" & dr.Item("简历5") & "|" & dr.Item("简历6")
-        Dim s As String = [resume]
-        Dim sa() As String = s.Split("|"c)
+        Dim sa() As String = [resume].Split("|"c)
         ReDim Preserve sa(23)
         Dim i As Integer
         For i = 0 To 23

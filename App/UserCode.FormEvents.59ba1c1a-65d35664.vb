@@ -8,9 +8,9 @@ Partial Public Module UserCode
 
  	Public Sub Click_59ba1c1a(ByVal e As Foxtable.ControlEventArgs)
 		'请在此处添加Button或者ComboBox的Click事件代码
-        Dim maxrow As Foxtable.Row
-		maxrow = Tables("机构").Current
-		If maxrow.Item("编号") = Nothing Then
+        Dim r As Foxtable.Row
+		r = Tables("机构").Current
+		If r.Item("编号") = Nothing Then
 			MessageBox.Show ("编号不能为空!","提示")
             e.Form.Controls("textbox1").Select()
 		Else
@@ -85,9 +85,9 @@ Partial Public Module UserCode
 	
 	Public Sub Click_5b7bc4ea(ByVal e As Foxtable.ControlEventArgs)
 		'请在此处添加Button或者ComboBox的Click事件代码
-		Dim maxrow As Foxtable.Row
-		maxrow = Tables("机构").Current
-		If maxrow.Item("编号") = Nothing Then
+		Dim r As Foxtable.Row
+		r = Tables("机构").Current
+		If r.Item("编号") = Nothing Then
 			MessageBox.Show ("编号不能为空!","提示")
 		Else
              Dim ctl As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox8")
@@ -156,7 +156,7 @@ Partial Public Module UserCode
 	
 	Public Sub Click_5f8f52c8(ByVal e As Foxtable.ControlEventArgs)
 		'请在此处添加Button或者ComboBox的Click事件代码
-		Forms("奖罚情况").Open(2147483647, 2147483647)
+		Forms("奖罚情况").Open(Integer.MaxValue, Integer.MaxValue)
 	End Sub
 	
 	Public Sub Click_ec3c3226(ByVal e As Foxtable.ControlEventArgs)
@@ -192,9 +192,9 @@ Partial Public Module UserCode
 	
 	Public Sub Click_60a7ffbb(ByVal e As Foxtable.ControlEventArgs)
 		'请在此处添加Button或者ComboBox的Click事件代码
-		Dim maxrow As Foxtable.Row
-		maxrow = Tables("数据").Current
-		If maxrow.Item("编号") = Nothing Then
+		Dim r As Foxtable.Row
+		r = Tables("数据").Current
+		If r.Item("编号") = Nothing Then
 			MessageBox.Show ("编号不能为空!","提示")
 			e.Form.Controls("textbox1").Select()
 		Else
@@ -272,9 +272,9 @@ Partial Public Module UserCode
                         FileSys.DeleteFile(ProjectPath & "Template\mdb.mdb", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
                     End If
                 Else
-                Dim TI As DialogResult
-                TI = MessageBox.Show("编号为:" & CRow.Item("编号") & "的数据已存在,是否覆盖原数据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-                If TI = DialogResult.Yes Then
+                Dim result As DialogResult
+                result = MessageBox.Show("编号为:" & CRow.Item("编号") & "的数据已存在,是否覆盖原数据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                If result = DialogResult.Yes Then
                     DataTables("数据").DeleteFor("[编号]='" & Replace(CRow.Item("编号") & "", "'", "''") & "'")
                     Dim mer2 As New Merger
                     mer2.SourcePath = ProjectPath & "Template\mdb.mdb"
@@ -311,9 +311,9 @@ Partial Public Module UserCode
 	
 	Public Sub Click_645b6095(ByVal e As Foxtable.ControlEventArgs)
 		'请在此处添加Button或者ComboBox的Click事件代码
-		Dim maxrow As Foxtable.Row
-		maxrow = Tables("机构").Current
-		If maxrow.Item("编号") = Nothing Then
+		Dim r As Foxtable.Row
+		r = Tables("机构").Current
+		If r.Item("编号") = Nothing Then
 			MessageBox.Show ("编号不能为空!","提示")
 			e.Form.Controls("textbox1").Select()
 		Else
@@ -339,10 +339,10 @@ Partial Public Module UserCode
 		cmd = New SQLCommand
 		cmd.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'"
 		
-		Dim ct2 As String
-		ct2 = cmd.ExecuteScalar 
+		Dim count As String
+		count = cmd.ExecuteScalar 
 		
-		If CType (ct2,Double) > 1 Or (CType (ct2,Double) = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
+		If count > 1 Or (count = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then
 			MessageBox.Show ("编号不能重复或为空!","提示")
 			e.Sender.Value = Nothing
 			e.Cancel = True 

@@ -4,9 +4,9 @@ Partial Public Module UserCode
 
 
     Public Sub Click_738a3e90(ByVal e As Foxtable.ControlEventArgs)  '数据录入 中的 按钮5 被单击
-        Dim Time = Foxtable.GlobalProperties.Tables("数据")
+        Dim t = Foxtable.GlobalProperties.Tables("数据")
         ' Case records skip every check, and their stored 审核结果 is left unchanged.
-        If Time.Current("个案") = "是" Then
+        If t.Current("个案") = "是" Then
             MessageBox.Show("个案无需审核!", "提示")
         Else
             Dim str3 As String
@@ -15,7 +15,7 @@ Partial Public Module UserCode
             tb5.Value = ""
             ' This takes the first standard row for the proposed level. Without one, the 学历 and
             ' 工作年限 checks below fail.
-            Dim dr As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("拟任级别标准").Find("拟任级别='" & Time.Current("拟任级别") & "'", "", 0)
+            Dim dr As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("拟任级别标准").Find("拟任级别='" & t.Current("拟任级别") & "'", "", 0)
 
             ' Applicants get three checks. Every other user gets five and is labelled as the
             ' review/approval stage.
@@ -25,7 +25,7 @@ Partial Public Module UserCode
                 tb5.Value = "初审阶段\审批阶段"
             End If
             ' A candidate passes when their 学历基数 is at or below the standard's value.
-            If dr IsNot Nothing AndAlso Time.Current("学历基数") <= dr("学历基数") Then
+            If dr IsNot Nothing AndAlso t.Current("学历基数") <= dr("学历基数") Then
                 Str1 = "y"
                 tb5.Value = tb5.Value & vbCrLf & vbCrLf & "学    历:通过"
             Else
@@ -37,7 +37,7 @@ Partial Public Module UserCode
             ' economic years and the financial years within them meet theirs. Example: standard 5,
             ' or 8 with 3; a candidate with 4, 9 and 3 passes by the second route. The candidate
             ' column 金融从业年限 is compared with the standard column 金融工作年限.
-            If dr IsNot Nothing AndAlso (Time.Current("金融从业年限") >= dr("金融工作年限") Or (Time.Current("经济工作年限") >= dr("经济工作年限") And Time.Current("其中金融年限") >= dr("其中金融年限"))) Then
+            If dr IsNot Nothing AndAlso (t.Current("金融从业年限") >= dr("金融工作年限") Or (t.Current("经济工作年限") >= dr("经济工作年限") And t.Current("其中金融年限") >= dr("其中金融年限"))) Then
                 Str2 = "y"
                 tb5.Value = tb5.Value & vbCrLf & "工作年限:通过"
             Else
@@ -47,7 +47,7 @@ Partial Public Module UserCode
 
             ' This must equal exactly fifteen 无 characters. The value is the fifteen combo values
             ' joined in order by the 任职状态意见表 save button.
-            If Time.Current("任职状态意见表") = "无无无无无无无无无无无无无无无" Then
+            If t.Current("任职状态意见表") = "无无无无无无无无无无无无无无无" Then
                 str3 = "y"
                 tb5.Value = tb5.Value & vbCrLf & "任职状态:通过"
             Else
@@ -58,7 +58,7 @@ Partial Public Module UserCode
             ' Str4 and Str5 stay unset for applicants, and the applicant verdict never reads them.
             If Foxtable.GlobalProperties.User.Name <> "申请人" Then
                 ' Only this exact pattern passes; any other value or order fails.
-                If Time.Current("任职资格审核表") = "是是是是是是是是否否否否否否否否否否" Then
+                If t.Current("任职资格审核表") = "是是是是是是是是否否否否否否否否否否" Then
                     Str4 = "y"
                     tb5.Value = tb5.Value & vbCrLf & "任职资格:通过"
                 Else
@@ -68,7 +68,7 @@ Partial Public Module UserCode
 
                 End If
 
-                If Time.Current("调档结果") = "是" Then
+                If t.Current("调档结果") = "是" Then
                     Str5 = "y"
                     tb5.Value = tb5.Value & vbCrLf & "现场调档:通过"
                 Else
@@ -78,11 +78,11 @@ Partial Public Module UserCode
             End If
             If (Foxtable.GlobalProperties.User.Name = "申请人") Then
                 If (Str1 & Str2 & str3) = "yyy" Then
-                    Time.Current("审核结果") = "y"
+                    t.Current("审核结果") = "y"
                     tb5.Value = tb5.Value & vbCrLf & vbCrLf & "资质审核结果:------通过"
                     MessageBox.Show("恭喜!资质审核通过!", "资质审核")
                 Else
-                    Time.Current("审核结果") = "n"
+                    t.Current("审核结果") = "n"
                     tb5.Value = tb5.Value & vbCrLf & vbCrLf & "资质审核结果:------未能通过"
                     MessageBox.Show("请注意!资质审核未能通过!", "资质审核")
                 End If
@@ -90,11 +90,11 @@ Partial Public Module UserCode
                 If (Str1 & Str2 & str3 & Str4 & Str5) = "yyyyy" Then
                     ' A non-applicant pass is stored as "ok", while an applicant pass is stored as
                     ' "y". Anything reading 审核结果 has to accept both.
-                    Time.Current("审核结果") = "ok"
+                    t.Current("审核结果") = "ok"
                     tb5.Value = tb5.Value & vbCrLf & vbCrLf & "资质审核结果:------通过"
                     MessageBox.Show("恭喜!资质审核通过!", "资质审核")
                 Else
-                    Time.Current("审核结果") = "n"
+                    t.Current("审核结果") = "n"
                     tb5.Value = tb5.Value & vbCrLf & vbCrLf & "资质审核结果:------未能通过"
                     MessageBox.Show("请注意!资质审核未能通过!", "资质审核")
                 End If
@@ -194,7 +194,7 @@ Partial Public Module UserCode
             ' The first 13 characters fill ComboBox1 to ComboBox13 in order, so a stored value
             ' needs at least 13 characters.
             For I As Byte = 0 To 12 Step 1
-                Dim cb1 As Foxtable.WinForm.ComboBox = Foxtable.GlobalProperties.Forms("安保条件表").Controls("ComboBox" & CStr(CInt(I) + 1))
+                Dim cb1 As Foxtable.WinForm.ComboBox = Foxtable.GlobalProperties.Forms("安保条件表").Controls("ComboBox" & (I + 1))
                 cb1.Value = Str.Substring(I, 1)
             Next
         End If

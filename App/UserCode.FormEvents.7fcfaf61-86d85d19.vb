@@ -101,19 +101,19 @@ x.Save(GlobalProperties.ProjectPath &"Results\机构补正.xls")
 ' protects every sheet with a random 12-character password that is never kept, so the sheets
 ' cannot be unprotected afterwards. This needs Excel installed.
 If R1("注册")="n" Then
-Dim sc As Object
-Dim sb As Object
+Dim app As Object
+Dim book As Object
 
-sc=CreateObject("Excel.Application")
-sb=sc.Workbooks.open(GlobalProperties.ProjectPath &"Results\机构补正.xls")
+app=CreateObject("Excel.Application")
+book=app.Workbooks.open(GlobalProperties.ProjectPath &"Results\机构补正.xls")
 
-For Each ss As Object In sb.Worksheets
+For Each sheet As Object In book.Worksheets
 Dim password as String = Foxtable.Rand.NextString(12)
-ss.Protect(password)
-Next ss
+sheet.Protect(password)
+Next sheet
 
-sb.Save()
-sc.quit()
+book.Save()
+app.quit()
 End If
  
 

@@ -362,18 +362,18 @@ Partial Public Module UserCode
 
     End Sub
     Public Sub Click_8b5c4179(ByVal e As Foxtable.ControlEventArgs)
-        Dim sorce As Foxtable.Row
+        Dim source As Foxtable.Row
         Dim DTC As Foxtable.DataRow
-        sorce = GlobalProperties.Tables("机构").Current
+        source = GlobalProperties.Tables("机构").Current
         ' Only approved applications (批复结果 = "核准") may be copied into 机构库.
-        If sorce("批复结果") <> "核准" Then
+        If source("批复结果") <> "核准" Then
             MessageBox.Show("该申请尚未核准,暂时不能更新!", "数据更新")
             Exit Sub
         Else
 
             ' Single quotes are doubled so names containing them cannot break the filter
             ' expression. A record counts as a duplicate when both 申请单位 and 单位 match.
-            Dim existUnit As String = "申请单位='" & Replace(sorce("申请单位") & "", "'", "''") & "'and 单位='" & Replace(sorce("拟设立机构名称") & "", "'", "''") & "'"
+            Dim existUnit As String = "申请单位='" & Replace(source("申请单位") & "", "'", "''") & "'and 单位='" & Replace(source("拟设立机构名称") & "", "'", "''") & "'"
             Dim row As Foxtable.DataRow
             row = GlobalProperties.DataTables("机构库").Find(existUnit)
             If row IsNot Nothing Then
@@ -385,35 +385,35 @@ Partial Public Module UserCode
 
                 ' The new 机构库 row is filled here but not saved in this handler.
                 DTC = GlobalProperties.DataTables("机构库").AddNew()
-                DTC("申请单位") = sorce("申请单位")
-                DTC("单位") = sorce("拟设立机构名称")
-                DTC("许可证号") = sorce("许可证号")
-                DTC("电话号码") = sorce("电话号码")
-                DTC("机构地址") = sorce("机构地址")
-                DTC("邮政编码") = sorce("邮编")
-                DTC("拟任人姓名") = sorce("拟设机构负责人")
-                DTC("批复日期") = sorce("批复日期")
-                MessageBox.Show("《" & sorce("拟设立机构名称") & "》已成功添加到机构库中!", "数据更新")
+                DTC("申请单位") = source("申请单位")
+                DTC("单位") = source("拟设立机构名称")
+                DTC("许可证号") = source("许可证号")
+                DTC("电话号码") = source("电话号码")
+                DTC("机构地址") = source("机构地址")
+                DTC("邮政编码") = source("邮编")
+                DTC("拟任人姓名") = source("拟设机构负责人")
+                DTC("批复日期") = source("批复日期")
+                MessageBox.Show("《" & source("拟设立机构名称") & "》已成功添加到机构库中!", "数据更新")
             End If
         End If
 
 
     End Sub
     Public Sub Click_8c198327(ByVal e As Foxtable.ControlEventArgs)
-        Dim body1, body2, body3, body4, body5, body6 As Foxtable.WinForm.ComboBox
-        body1 = GlobalProperties.Forms("设立条件表").Controls("ComboBox1")
-        body2 = GlobalProperties.Forms("设立条件表").Controls("ComboBox2")
-        body3 = GlobalProperties.Forms("设立条件表").Controls("ComboBox3")
-        body4 = GlobalProperties.Forms("设立条件表").Controls("ComboBox4")
-        body5 = GlobalProperties.Forms("设立条件表").Controls("ComboBox5")
-        body6 = GlobalProperties.Forms("设立条件表").Controls("ComboBox6")
+        Dim combo1, combo2, combo3, combo4, combo5, combo6 As Foxtable.WinForm.ComboBox
+        combo1 = GlobalProperties.Forms("设立条件表").Controls("ComboBox1")
+        combo2 = GlobalProperties.Forms("设立条件表").Controls("ComboBox2")
+        combo3 = GlobalProperties.Forms("设立条件表").Controls("ComboBox3")
+        combo4 = GlobalProperties.Forms("设立条件表").Controls("ComboBox4")
+        combo5 = GlobalProperties.Forms("设立条件表").Controls("ComboBox5")
+        combo6 = GlobalProperties.Forms("设立条件表").Controls("ComboBox6")
         Dim va1, va2, va3, va4, va5, va6 As String
-        va1 = body1.Value
-        va2 = body2.Value
-        va3 = body3.Value
-        va4 = body4.Value
-        va5 = body5.Value
-        va6 = body6.Value
+        va1 = combo1.Value
+        va2 = combo2.Value
+        va3 = combo3.Value
+        va4 = combo4.Value
+        va5 = combo5.Value
+        va6 = combo6.Value
         ' All six boxes must have a value, or nothing is written to the current row.
         If (va1 Is Nothing Or va2 Is Nothing Or va3 Is Nothing Or va4 Is Nothing Or va5 Is Nothing Or va6 Is Nothing) Then
             MessageBox.Show("数据填写不完整,请检查!", "提示")

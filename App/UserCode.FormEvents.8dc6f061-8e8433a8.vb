@@ -51,18 +51,17 @@ Mybook = New XLS.Book (ProjectPath & "Template\高管\报告制高管申报.xls"
 '填充数据
 Dim Sheet As XLS.Sheet
 Sheet = Mybook.Sheets("报告")
-Dim t1,t2,t3,t0,t4,t5,t6 As String
-Dim strs(),strs1(),strs2(),strs3(),strs4(),strs5(),strs6(),strs0() As Byte
-Dim Currentrow,Currentcol,sixcol As Short
-Dim Rowh, Rows As Row
-Dim sichucol As String
-Rows = Tables("数据").Current
+Dim t1,t2,t3,t0,t5,t6 As String
+Dim strs(),strs1(),strs3(),strs5(),strs6(),strs0() As Byte
+Dim Currentrow As Short
+Dim r As Row
+r = Tables("数据").Current
 Dim pp,pp1,pp2,pp3,pp5,pp6,pp0 As String
 ' Rows are incremented before each write, so the report body starts at row 5.
 Currentrow = 4
 
 '--------------------填写报告--------------------
-t1 = "    根据四项制度要求及工作需要,经" & Rows.[Item]("申请单位") & "党委办公会议研究决定,将" & Rows.[Item]("拟任人姓名") & "同志变动到" & Rows.[Item]("申请单位") & Rows.[Item]("拟任职单位") & "任" & Rows.[Item]("拟任职务") & "职务."
+t1 = "    根据四项制度要求及工作需要,经" & r.[Item]("申请单位") & "党委办公会议研究决定,将" & r.[Item]("拟任人姓名") & "同志变动到" & r.[Item]("申请单位") & r.[Item]("拟任职单位") & "任" & r.[Item]("拟任职务") & "职务."
 ' Wrapping is measured in bytes of the system ANSI code page, not in characters, so each row holds
 ' at most 58 bytes; 29 characters of two bytes each fill a row.
 strs= System.text.Encoding.Default.GetBytes(t1.ToCharArray())
@@ -91,19 +90,19 @@ Currentrow = Currentrow + 1
 Sheet(Currentrow,1).Value = t1
 
 ' A blank 政治面貌 drops the clause and ends the sentence with a full stop.
-If Rows.[Item]("政治面貌") > "" Then
-	pp3 = "," & Rows.[Item]("政治面貌") & ","
+If r.[Item]("政治面貌") > "" Then
+	pp3 = "," & r.[Item]("政治面貌") & ","
 Else
 	pp3 = "."
 End If
 
-If Rows.[Item]("专业技术职称") > "" Then
-	pp2 = "," & Rows.[Item]("专业技术职称") & "."
+If r.[Item]("专业技术职称") > "" Then
+	pp2 = "," & r.[Item]("专业技术职称") & "."
 Else
 	pp2 = "."
 End If
 
-t2 = "    " & Rows.[Item]("拟任人姓名") & "," & Rows.[Item]("性别") & "," & Rows.[Item]("出生年月") & "出生," & Rows.[Item]("民族") & pp3 & Rows.[Item]("学历") & "学历" & pp2 & "经" & Rows.[Item]("使用单位") & "批准,该同志于" & Format(Rows.[Item]("原职任职时间"), "yyyy年M月d日") & "由" & Rows.[Item]("申请单位") & "任命为" & Rows.[Item]("原任职单位")&Rows.[Item]("原任职务") & "职务."
+t2 = "    " & r.[Item]("拟任人姓名") & "," & r.[Item]("性别") & "," & r.[Item]("出生年月") & "出生," & r.[Item]("民族") & pp3 & r.[Item]("学历") & "学历" & pp2 & "经" & r.[Item]("使用单位") & "批准,该同志于" & Format(r.[Item]("原职任职时间"), "yyyy年M月d日") & "由" & r.[Item]("申请单位") & "任命为" & r.[Item]("原任职单位")&r.[Item]("原任职务") & "职务."
 strs1= System.text.Encoding.Default.GetBytes(t2.ToCharArray())
 Dim s1 As Integer = 0
 While System.text.Encoding.Default.GetBytes ( t2).Length > 58
@@ -123,7 +122,7 @@ End While
 Currentrow = Currentrow + 1
 Sheet(Currentrow,1).Value = t2
 
-t3 = "    根据《银监会农村中小金融机构行政许可事项实施办法》相关规定," & Rows.[Item]("拟任人姓名") & "同志拟新任职务的任职资格条件,职务名称,职责,权限与其目前拥有的有效任职资格条件,职务名称,职责,权限相同,不存在不符合任职资格条件的情形."
+t3 = "    根据《银监会农村中小金融机构行政许可事项实施办法》相关规定," & r.[Item]("拟任人姓名") & "同志拟新任职务的任职资格条件,职务名称,职责,权限与其目前拥有的有效任职资格条件,职务名称,职责,权限相同,不存在不符合任职资格条件的情形."
 strs3= System.text.Encoding.Default.GetBytes(t3.ToCharArray())
 Dim s3 As Integer = 0
 While System.text.Encoding.Default.GetBytes ( t3).Length > 58
@@ -149,16 +148,16 @@ Sheet(Currentrow,1).Value ="    特此报告"
 
 ' Skipping three rows leaves two blank rows above the signature block.
 Currentrow = Currentrow + 3
-Sheet(Currentrow,1).Value = "                         " & Rows.[Item]("申请单位")
+Sheet(Currentrow,1).Value = "                         " & r.[Item]("申请单位")
 Currentrow = Currentrow + 1
-Sheet(Currentrow,1).Value = "                          " & Format(Rows.[Item]("申请日期"), "yyyy年M月d日")
+Sheet(Currentrow,1).Value = "                          " & Format(r.[Item]("申请日期"), "yyyy年M月d日")
 
 
 '--------------------填写承诺书--------------------
 Sheet = Mybook.Sheets("承诺书")
 ' The letter body starts at row 3.
 Currentrow = 2
-t5 = "    作为" & Rows.[Item]("申请单位") & Rows.[Item]("拟任职单位") & Rows.[Item]("拟任职务") & "人选,依据国家法律,法规和农村信用社章程规定,本人作如下承诺:"
+t5 = "    作为" & r.[Item]("申请单位") & r.[Item]("拟任职单位") & r.[Item]("拟任职务") & "人选,依据国家法律,法规和农村信用社章程规定,本人作如下承诺:"
 strs5= System.text.Encoding.Default.GetBytes(t5.ToCharArray())
 Dim s5 As Integer = 0
 While System.text.Encoding.Default.GetBytes ( t5).Length > 58
@@ -178,7 +177,7 @@ End While
 Currentrow = Currentrow + 1
 Sheet(Currentrow,1).Value = t5
 
-t6 = "    一,本人同意作为" & Rows.[Item]("申请单位") & Rows.[Item]("拟任职单位") & Rows.[Item]("拟任职务") & "拟任人选."
+t6 = "    一,本人同意作为" & r.[Item]("申请单位") & r.[Item]("拟任职单位") & r.[Item]("拟任职务") & "拟任人选."
 strs6= System.text.Encoding.Default.GetBytes(t6.ToCharArray())
 Dim s6 As Integer = 0
 While System.text.Encoding.Default.GetBytes ( t6).Length > 58
@@ -205,7 +204,7 @@ Currentrow = Currentrow + 1
 Sheet(Currentrow,1).Value ="    三,本人无违法违纪行为,不良记录和其他不适宜担任农村信用"
 Currentrow = Currentrow + 1
 Sheet(Currentrow,1).Value ="社高级管理人员的行为."
-t0 = "    四,本人承诺向" & Rows.[Item]("申请单位") & "披露的有关本人个人资料全部真实,完整且不存在虚假或重大遗漏,否则将承担相应的法律责任."
+t0 = "    四,本人承诺向" & r.[Item]("申请单位") & "披露的有关本人个人资料全部真实,完整且不存在虚假或重大遗漏,否则将承担相应的法律责任."
 strs0= System.text.Encoding.Default.GetBytes(t0.ToCharArray())
 Dim s0 As Integer = 0
 While System.text.Encoding.Default.GetBytes ( t0).Length > 58
@@ -250,7 +249,7 @@ Sheet(Currentrow,1).Value = t0
 Currentrow = Currentrow + 2
 Sheet(Currentrow,1).Value ="                         承诺人签字:"
 Currentrow = Currentrow + 2
-Sheet(Currentrow,1).Value = "                          " & Format(Rows.[Item]("申请日期"), "yyyy年M月d日")
+Sheet(Currentrow,1).Value = "                          " & Format(r.[Item]("申请日期"), "yyyy年M月d日")
 
 
 Mybook.Build
@@ -303,15 +302,15 @@ Sheet = Mybook.Sheets("申请")
 
 Dim t1 As String
 Dim strs() As Byte
-Dim Currentrow,Currentcol,sixcol As Short
-Dim Rows As Row
-Rows = Tables("机构").Current
+Dim Currentrow As Short
+Dim r As Row
+r = Tables("机构").Current
 Dim pp As String
 Currentrow = 2
 ' The title and addressee go in fixed rows 1 and 2. The body wraps from row 3 down.
-Sheet(1,1).Value = "关于" & Rows.[Item]("申请单位") & Rows.[Item]("拟设立机构名称") & "变更住所的请示"
-Sheet(2,1).Value = Rows.[Item]("使用单位") & ":"
-t1 = "    根据业务发展及金融服务需要,经" & Rows.[Item]("申请单位") & "党委办公会议研究决定,拟将" & Rows.[Item]("申请单位") & Rows.[Item]("拟设立机构名称") & "住所由" & Rows.[Item]("变更前住所") & "变更为" & Rows.[Item]("变更后住所") & "."
+Sheet(1,1).Value = "关于" & r.[Item]("申请单位") & r.[Item]("拟设立机构名称") & "变更住所的请示"
+Sheet(2,1).Value = r.[Item]("使用单位") & ":"
+t1 = "    根据业务发展及金融服务需要,经" & r.[Item]("申请单位") & "党委办公会议研究决定,拟将" & r.[Item]("申请单位") & r.[Item]("拟设立机构名称") & "住所由" & r.[Item]("变更前住所") & "变更为" & r.[Item]("变更后住所") & "."
 strs= System.text.Encoding.Default.GetBytes(t1.ToCharArray())
 Dim s As Integer = 0
 While System.text.Encoding.Default.GetBytes ( t1).Length > 58
@@ -331,11 +330,11 @@ End While
 Currentrow = Currentrow + 1
 Sheet(Currentrow,1).Value = t1
 Currentrow = Currentrow + 1
-Sheet(Currentrow,1).Value = "    以上事项,提呈" & Rows.[Item]("使用单位简称") & "行政许可."
+Sheet(Currentrow,1).Value = "    以上事项,提呈" & r.[Item]("使用单位简称") & "行政许可."
 Currentrow = Currentrow + 3
-Sheet(Currentrow,1).Value = "                   " & Rows.[Item]("申请单位")
+Sheet(Currentrow,1).Value = "                   " & r.[Item]("申请单位")
 Currentrow = Currentrow + 1
-Sheet(Currentrow,1).Value = "                        " & Format(Rows.[Item]("申请日期"), "yyyy年M月d日")
+Sheet(Currentrow,1).Value = "                        " & Format(r.[Item]("申请日期"), "yyyy年M月d日")
 
 
 Mybook.Build

@@ -13,8 +13,8 @@ Partial Public Module UserCode
         Dim YSelect As New SQLCommand
 
         YSelect.CommandText = ("SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'")
-        Dim YPost As String = YSelect.ExecuteScalar
-        If (YPost > 1) Or (YPost = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or (e.Sender.Value Is Nothing) Then
+        Dim count As String = YSelect.ExecuteScalar
+        If (count > 1) Or (count = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or (e.Sender.Value Is Nothing) Then
             MessageBox.Show("编号不能重复或为空!", "提示")
             e.Sender.Value = Nothing
             e.Cancel = True
@@ -119,12 +119,12 @@ Partial Public Module UserCode
     Public Sub Enter_ade7f7b1(ByVal e As Foxtable.ControlEventArgs)
         '获取焦点时触发事件
         '控件参数中Sender为控件本身对象，如e.Sender.Value可以获取控件的值
-        Dim CTable As ComboBox = GlobalProperties.Forms("高管维护").Controls("ComboBox2")
+        Dim combo As ComboBox = GlobalProperties.Forms("高管维护").Controls("ComboBox2")
 
         '以下是动态设定ComboBox的列表值.如不需要动态设定可将此段代码删除
         '方法1：使用GetComboListString方法获取以分号分隔的内容字符串，其中两个参数分别为作为ComboBox值和文字的字段名
         '         也可以直接使用类似"1;a|2;b|3;c"的分号分隔字符串
-        CTable.ComboList = GlobalProperties.DataTables("设置").GetComboListString("民族")
+        combo.ComboList = GlobalProperties.DataTables("设置").GetComboListString("民族")
     End Sub
 
     Public Sub Click_af9e0db9(ByVal e As Foxtable.ControlEventArgs)
@@ -159,37 +159,37 @@ Partial Public Module UserCode
 
         If R.IsNull("任职状态意见表") Then
         Else
-            Dim CTable1 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox1")
-            Dim CTable2 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox2")
-            Dim CTable3 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox3")
-            Dim CTable4 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox4")
-            Dim CTable5 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox5")
-            Dim CTable6 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox6")
-            Dim CTable7 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox7")
-            Dim CTable8 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox8")
-            Dim CTable9 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox9")
-            Dim CTable10 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox10")
-            Dim CTable11 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox11")
-            Dim CTable12 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox12")
-            Dim CTable13 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox13")
-            Dim CTable14 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox14")
-            Dim CTable15 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox15")
+            Dim combo1 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox1")
+            Dim combo2 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox2")
+            Dim combo3 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox3")
+            Dim combo4 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox4")
+            Dim combo5 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox5")
+            Dim combo6 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox6")
+            Dim combo7 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox7")
+            Dim combo8 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox8")
+            Dim combo9 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox9")
+            Dim combo10 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox10")
+            Dim combo11 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox11")
+            Dim combo12 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox12")
+            Dim combo13 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox13")
+            Dim combo14 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox14")
+            Dim combo15 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox15")
 
-            CTable1.Value = y.Substring(0, 1)
-            CTable2.Value = y.Substring(1, 1)
-            CTable3.Value = y.Substring(2, 1)
-            CTable4.Value = y.Substring(3, 1)
-            CTable5.Value = y.Substring(4, 1)
-            CTable6.Value = y.Substring(5, 1)
-            CTable7.Value = y.Substring(6, 1)
-            CTable8.Value = y.Substring(7, 1)
-            CTable9.Value = y.Substring(8, 1)
-            CTable10.Value = y.Substring(9, 1)
-            CTable11.Value = y.Substring(10, 1)
-            CTable12.Value = y.Substring(11, 1)
-            CTable13.Value = y.Substring(12, 1)
-            CTable14.Value = y.Substring(13, 1)
-            CTable15.Value = y.Substring(14, 1)
+            combo1.Value = y.Substring(0, 1)
+            combo2.Value = y.Substring(1, 1)
+            combo3.Value = y.Substring(2, 1)
+            combo4.Value = y.Substring(3, 1)
+            combo5.Value = y.Substring(4, 1)
+            combo6.Value = y.Substring(5, 1)
+            combo7.Value = y.Substring(6, 1)
+            combo8.Value = y.Substring(7, 1)
+            combo9.Value = y.Substring(8, 1)
+            combo10.Value = y.Substring(9, 1)
+            combo11.Value = y.Substring(10, 1)
+            combo12.Value = y.Substring(11, 1)
+            combo13.Value = y.Substring(12, 1)
+            combo14.Value = y.Substring(13, 1)
+            combo15.Value = y.Substring(14, 1)
         End If
 
     End Sub
@@ -361,23 +361,23 @@ Partial Public Module UserCode
     Public Sub Enter_b9b178e8(ByVal e As Foxtable.ControlEventArgs)
         '获取焦点时触发事件
         '控件参数中Sender为控件本身对象，如e.Sender.Value可以获取控件的值
-        Dim CTable As ComboBox = GlobalProperties.Forms("高管统计").Controls("ComboBox1")
+        Dim combo As ComboBox = GlobalProperties.Forms("高管统计").Controls("ComboBox1")
 
         '以下是动态设定ComboBox的列表值.如不需要动态设定可将此段代码删除
         '方法1：使用GetComboListString方法获取以分号分隔的内容字符串，其中两个参数分别为作为ComboBox值和文字的字段名
         '         也可以直接使用类似"1;a|2;b|3;c"的分号分隔字符串
-        CTable.ComboList = GlobalProperties.DataTables("高管库").GetComboListString("申请单位")
+        combo.ComboList = GlobalProperties.DataTables("高管库").GetComboListString("申请单位")
     End Sub
 
     Public Sub Enter_b9c51afe(ByVal e As Foxtable.ControlEventArgs)
         '获取焦点时触发事件
         '控件参数中Sender为控件本身对象，如e.Sender.Value可以获取控件的值
-        Dim CTable As ComboBox = GlobalProperties.Forms("核准制数据").Controls("ComboBox2")
+        Dim combo As ComboBox = GlobalProperties.Forms("核准制数据").Controls("ComboBox2")
 
         '以下是动态设定ComboBox的列表值.如不需要动态设定可将此段代码删除
         '方法1：使用GetComboListString方法获取以分号分隔的内容字符串，其中两个参数分别为作为ComboBox值和文字的字段名
         '         也可以直接使用类似"1;a|2;b|3;c"的分号分隔字符串
-        CTable.ComboList = GlobalProperties.DataTables("拟任级别标准").GetComboListString("拟任级别")
+        combo.ComboList = GlobalProperties.DataTables("拟任级别标准").GetComboListString("拟任级别")
     End Sub
 
     Public Sub Click_bc0ef43d(ByVal e As Foxtable.ControlEventArgs)
@@ -423,37 +423,37 @@ Partial Public Module UserCode
 
         If R.IsNull("任职状态意见表") Then
         Else
-            Dim CTable1 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox1")
-            Dim CTable2 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox2")
-            Dim CTable3 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox3")
-            Dim CTable4 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox4")
-            Dim CTable5 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox5")
-            Dim CTable6 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox6")
-            Dim CTable7 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox7")
-            Dim CTable8 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox8")
-            Dim CTable9 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox9")
-            Dim CTable10 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox10")
-            Dim CTable11 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox11")
-            Dim CTable12 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox12")
-            Dim CTable13 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox13")
-            Dim CTable14 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox14")
-            Dim CTable15 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox15")
+            Dim combo1 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox1")
+            Dim combo2 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox2")
+            Dim combo3 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox3")
+            Dim combo4 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox4")
+            Dim combo5 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox5")
+            Dim combo6 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox6")
+            Dim combo7 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox7")
+            Dim combo8 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox8")
+            Dim combo9 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox9")
+            Dim combo10 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox10")
+            Dim combo11 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox11")
+            Dim combo12 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox12")
+            Dim combo13 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox13")
+            Dim combo14 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox14")
+            Dim combo15 As ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox15")
 
-            CTable1.Value = y.Substring(0, 1)
-            CTable2.Value = y.Substring(1, 1)
-            CTable3.Value = y.Substring(2, 1)
-            CTable4.Value = y.Substring(3, 1)
-            CTable5.Value = y.Substring(4, 1)
-            CTable6.Value = y.Substring(5, 1)
-            CTable7.Value = y.Substring(6, 1)
-            CTable8.Value = y.Substring(7, 1)
-            CTable9.Value = y.Substring(8, 1)
-            CTable10.Value = y.Substring(9, 1)
-            CTable11.Value = y.Substring(10, 1)
-            CTable12.Value = y.Substring(11, 1)
-            CTable13.Value = y.Substring(12, 1)
-            CTable14.Value = y.Substring(13, 1)
-            CTable15.Value = y.Substring(14, 1)
+            combo1.Value = y.Substring(0, 1)
+            combo2.Value = y.Substring(1, 1)
+            combo3.Value = y.Substring(2, 1)
+            combo4.Value = y.Substring(3, 1)
+            combo5.Value = y.Substring(4, 1)
+            combo6.Value = y.Substring(5, 1)
+            combo7.Value = y.Substring(6, 1)
+            combo8.Value = y.Substring(7, 1)
+            combo9.Value = y.Substring(8, 1)
+            combo10.Value = y.Substring(9, 1)
+            combo11.Value = y.Substring(10, 1)
+            combo12.Value = y.Substring(11, 1)
+            combo13.Value = y.Substring(12, 1)
+            combo14.Value = y.Substring(13, 1)
+            combo15.Value = y.Substring(14, 1)
         End If
     End Sub
 

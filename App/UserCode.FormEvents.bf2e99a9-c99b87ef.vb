@@ -10,7 +10,7 @@ Imports System.Runtime.InteropServices
 Partial Public Module UserCode
 
     Public Sub Click_bf2e99a9(ByVal e As Foxtable.ControlEventArgs)    '按钮[导出数据]的Click事件代码写在本过程内
-        Dim tmy As String
+        Dim bianhao As String
         Dim sfd As SaveFileDialog
         Dim mr As Row = Tables("机构").Current
 
@@ -26,7 +26,7 @@ Partial Public Module UserCode
                 GlobalProperties.FileSys.DeleteFile(GlobalProperties.ProjectPath & "Template\mdb.mdb", FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
             End If
         End If
-        tmy = Tables("机构").Current.Item("编号")
+        bianhao = Tables("机构").Current.Item("编号")
         sfd = New SaveFileDialog
         sfd.Filter = "导出数据|*.pyh"
         If sfd.ShowDialog() = DialogResult.OK Then
@@ -34,13 +34,13 @@ Partial Public Module UserCode
             tExp.SourceTableName = "机构"
             tExp.FilePath = GlobalProperties.ProjectPath & "Template\mdb.mdb"
             '过滤指定条件的行
-            tExp.Filter = "[编号]= '" & tmy & "'"
+            tExp.Filter = "[编号]= '" & bianhao & "'"
             tExp.Export()
             EncryptFunction.EncryptFile(GlobalProperties.ProjectPath & "Template\mdb.mdb", sfd.FileName, "ENCRYPTION_KEY_PLACEHOLDER")
             If GlobalProperties.FileSys.FileExists(GlobalProperties.ProjectPath & "Template\mdb.mdb") Then
                 GlobalProperties.FileSys.DeleteFile(GlobalProperties.ProjectPath & "Template\mdb.mdb", FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
             End If
-            MessageBox.Show("编号为:" & tmy & "的数据已导出到" & sfd.FileName)
+            MessageBox.Show("编号为:" & bianhao & "的数据已导出到" & sfd.FileName)
         End If
     End Sub
 
@@ -72,8 +72,8 @@ Partial Public Module UserCode
         With Tables("数据").Current
             Dim birthYear As Int16 = .Item("出生年月").SubString(0, 4)
             Dim applyYear As Int16 = .Item("申请日期").Year
-            Dim year As Int16 = applyYear - birthYear
-            sheet(5, 4).Value = year
+            Dim age As Int16 = applyYear - birthYear
+            sheet(5, 4).Value = age
         End With
 
         book.Build()
@@ -152,8 +152,8 @@ Partial Public Module UserCode
             With Tables("数据").Current
                 Dim birthYear As Int16 = .Item("出生年月").SubString(0, 4)
                 Dim applyYear As Int16 = .Item("申请日期").Year
-                Dim year As Int16 = applyYear - birthYear
-                sheet(5, 4).Value = year
+                Dim age As Int16 = applyYear - birthYear
+                sheet(5, 4).Value = age
             End With
 
             book.Build()
@@ -193,13 +193,13 @@ Partial Public Module UserCode
 
 
     Public Sub Click_c5cecb0a(ByVal e As Foxtable.ControlEventArgs)    '按钮[查找]的Click事件代码写在本过程内
-        Dim str As WinForm.TextBox = e.Form.Controls("TextBox5")
-        If str.Value = Nothing Then
+        Dim tb As WinForm.TextBox = e.Form.Controls("TextBox5")
+        If tb.Value = Nothing Then
             MessageBox.Show("请输入查询条件!")
             Exit Sub
         End If
         With CurrentTable
-            Dim sel As Integer = .Find(str.Value, .RowSel + 1, "拟任职单位", False, False, True)
+            Dim sel As Integer = .Find(tb.Value, .RowSel + 1, "拟任职单位", False, False, True)
             If sel > -1 Then
                 .Position = sel
             Else

@@ -126,8 +126,8 @@ Forms("机构设立审批回馈").Open(Integer.MaxValue, Integer.MaxValue)
             MessageBox.Show("模板文件不存在!", "提示")
             Exit Sub
         End If
-        Dim fileName, pText As String
-        Dim myTable As Foxtable.XLS.Sheet
+        Dim str, pText As String
+        Dim sheet As Foxtable.XLS.Sheet
         Dim preSheet As Foxtable.XLS.Sheet
         Dim tex As Byte()
         Dim pText1 As Byte()
@@ -152,36 +152,36 @@ Forms("机构设立审批回馈").Open(Integer.MaxValue, Integer.MaxValue)
         If row1("申请事项") = "机构终止" Then preSheet(10, 2).Value = "1,申请文件;2,董事(理事)会同意机构终止的决议;3,机构终止方案;4,机构终止小组成员名单,简历和职责;5,停止吸收存款公告样式;6,申请人联系方式."
         ' The first row written is 5, because rowNo is incremented before every write.
         Dim rowNo As Short = 4 '行号
-        myTable = book.Sheets("通知书")
-        fileName = "    你社《关于" & row1("申请单位") & row1("拟设立机构名称") & row1("申请事项") & "的请示》(" & row1("申请文件编号") & ")收悉."
+        sheet = book.Sheets("通知书")
+        str = "    你社《关于" & row1("申请单位") & row1("拟设立机构名称") & row1("申请事项") & "的请示》(" & row1("申请文件编号") & ")收悉."
 
         ' Splits the sentence into rows of at most 58 bytes in the system ANSI encoding, where a
         ' Chinese character usually takes 2 bytes, so a full row holds about 29 characters.
-        tex = System.Text.Encoding.Default.GetBytes(fileName.ToCharArray)       '开始将fileName分段成小于59个字节的字符串
+        tex = System.Text.Encoding.Default.GetBytes(str.ToCharArray)       '开始将str分段成小于59个字节的字符串
         Dim i As Integer = 0
         Do While True
-            If System.Text.Encoding.Default.GetBytes(fileName).Length <= 58 Then
+            If System.Text.Encoding.Default.GetBytes(str).Length <= 58 Then
                 rowNo = rowNo + 1
-                myTable(rowNo, 1).Value = fileName '赋值
+                sheet(rowNo, 1).Value = str '赋值
                 Exit Do
             End If
             rowNo = rowNo + 1
             ' A 58-byte cut can fall inside a two-byte character. The decoded text then no longer
-            ' occurs in fileName, so the cut is retried at 57 bytes.
+            ' occurs in str, so the cut is retried at 57 bytes.
             pText = New String(System.Text.Encoding.Default.GetChars(tex, 0, 58)) '取58个字节转成字符串
-            If fileName.IndexOf(pText) = -1 Then
+            If str.IndexOf(pText) = -1 Then
                 pText = New String(System.Text.Encoding.Default.GetChars(tex, 0, 57))   '取57个字节转成字符串
             End If
 
-            myTable(rowNo, 1).Value = pText       '赋值
+            sheet(rowNo, 1).Value = pText       '赋值
             ' The taken chunk is removed from the remaining text, and the loop works on what is
             ' left.
-            fileName = fileName.Replace(pText, "")   '将已经取出的字符串内容替换为空
-            tex = System.Text.Encoding.Default.GetBytes(fileName.ToCharArray)  '将剩余已经替换为空的字符串再重新转为Byte数组
+            str = str.Replace(pText, "")   '将已经取出的字符串内容替换为空
+            tex = System.Text.Encoding.Default.GetBytes(str.ToCharArray)  '将剩余已经替换为空的字符串再重新转为Byte数组
 
-            If System.Text.Encoding.Default.GetBytes(fileName).Length <= 58 Then
+            If System.Text.Encoding.Default.GetBytes(str).Length <= 58 Then
                 rowNo = rowNo + 1
-                myTable(rowNo, 1).Value = fileName '赋值
+                sheet(rowNo, 1).Value = str '赋值
                 Exit Do
             End If
             ' This caps the loop at 10000 rounds, so it cannot spin forever if a chunk never
@@ -193,30 +193,30 @@ Forms("机构设立审批回馈").Open(Integer.MaxValue, Integer.MaxValue)
         Loop
 
 
-        Dim fileName1 As String = "    根据《中华人民共和国行政许可法》,《中华人民共和国银行业监督管理法》,《中国银行业监督管理委员会农村中小金融机构行政许可事项实施办法》等规定,我局从即日起受理你社上述申请."
+        Dim str1 As String = "    根据《中华人民共和国行政许可法》,《中华人民共和国银行业监督管理法》,《中国银行业监督管理委员会农村中小金融机构行政许可事项实施办法》等规定,我局从即日起受理你社上述申请."
         ' The legal-basis paragraph goes through the same byte splitting and continues from the
         ' row where the first paragraph ended.
-        pText1 = System.Text.Encoding.Default.GetBytes(fileName1.ToCharArray)       '开始将fileName1分段成小于59个字节的字符串
+        pText1 = System.Text.Encoding.Default.GetBytes(str1.ToCharArray)       '开始将str1分段成小于59个字节的字符串
         Dim j As Integer = 0
         Do While True
-            If System.Text.Encoding.Default.GetBytes(fileName1).Length <= 58 Then
+            If System.Text.Encoding.Default.GetBytes(str1).Length <= 58 Then
                 rowNo = rowNo + 1
-                myTable(rowNo, 1).Value = fileName1 '赋值
+                sheet(rowNo, 1).Value = str1 '赋值
                 Exit Do
             End If
             rowNo = rowNo + 1
             pText = New String(System.Text.Encoding.Default.GetChars(pText1, 0, 58)) '取58个字节转成字符串
-            If fileName1.IndexOf(pText) = -1 Then
+            If str1.IndexOf(pText) = -1 Then
                 pText = New String(System.Text.Encoding.Default.GetChars(pText1, 0, 57))   '取57个字节转成字符串
             End If
 
-            myTable(rowNo, 1).Value = pText       '赋值
-            fileName1 = fileName1.Replace(pText, "")   '将已经取出的字符串内容替换为空
-            pText1 = System.Text.Encoding.Default.GetBytes(fileName1.ToCharArray)  '将剩余已经替换为空的字符串再重新转为Byte数组
+            sheet(rowNo, 1).Value = pText       '赋值
+            str1 = str1.Replace(pText, "")   '将已经取出的字符串内容替换为空
+            pText1 = System.Text.Encoding.Default.GetBytes(str1.ToCharArray)  '将剩余已经替换为空的字符串再重新转为Byte数组
 
-            If System.Text.Encoding.Default.GetBytes(fileName1).Length <= 58 Then
+            If System.Text.Encoding.Default.GetBytes(str1).Length <= 58 Then
                 rowNo = rowNo + 1
-                myTable(rowNo, 1).Value = fileName1 '赋值
+                sheet(rowNo, 1).Value = str1 '赋值
                 Exit Do
             End If
             j = j + 1   '防止出现死循环
@@ -225,8 +225,8 @@ Forms("机构设立审批回馈").Open(Integer.MaxValue, Integer.MaxValue)
             End If
         Loop
         ' The closing line goes one row below the text, and the date goes two rows below that.
-        myTable(rowNo + 1, 1).Value = "    特此通知"
-        myTable(rowNo + 3, 1).Value = "                        " & Format(row1("受理日期"), "yyyy年M月d日")
+        sheet(rowNo + 1, 1).Value = "    特此通知"
+        sheet(rowNo + 3, 1).Value = "                        " & Format(row1("受理日期"), "yyyy年M月d日")
         book.Build()
         book.Save(ProjectPath + "Results\机构受理.xls")
         ' Each sheet gets a random 12-character password that is never stored, so the saved
@@ -315,8 +315,8 @@ Forms("机构设立审批回馈").Open(Integer.MaxValue, Integer.MaxValue)
         Foxtable.GlobalProperties.DataTables("机构库").Load(True)
         Dim myBook As New Foxtable.XLS.Book(ProjectPath + "Template\高管\机构高管.xls")
         Dim fileName As String = ProjectPath + "Results\机构高管统计.xls"
-        Dim mytable As Foxtable.XLS.Sheet = myBook.Sheets("机构")
-        mytable(2, 1).Value = "单位:" & cm.Value
+        Dim sheet As Foxtable.XLS.Sheet = myBook.Sheets("机构")
+        sheet(2, 1).Value = "单位:" & cm.Value
         myBook.Build()
         ' The 高管 sheet is removed after Build, so the saved workbook does not contain it.
         myBook.Sheets.remove("高管")

@@ -95,7 +95,7 @@ Partial Public Module UserCode
         If D.Item("注册") = "n" Then
             Dim a1 As New Microsoft.Office.Interop.Excel.Application
             Dim wb As Microsoft.Office.Interop.Excel.Workbook
-            wb = a1.Workbooks.Open(DirectCast(ProjectPath & "Results\机构设立申请.xls", String))
+            wb = a1.Workbooks.Open(ProjectPath & "Results\机构设立申请.xls")
             For Each Sheet As Microsoft.Office.Interop.Excel.Worksheet In wb.Worksheets
                 ' A new password is drawn for each sheet and is not kept, so these sheets cannot
                 ' be unprotected with it later.
@@ -119,10 +119,10 @@ Partial Public Module UserCode
         ' Single quotes are doubled so that a quote in the value cannot end the SQL string
         ' literal.
         sqlCmd.CommandText = "SELECT count(编号) FROM {数据} WHERE 编号='" & Replace(e.Sender.Value & "", "'", "''") & "'"
-        Dim z As String = sqlCmd.ExecuteScalar
+        Dim count As String = sqlCmd.ExecuteScalar
         ' A count of 1 is accepted only when the match is the row being edited. Two or more
         ' matches, or an empty value, is rejected. Cancelling keeps focus on the control.
-        If z > 1 Or (z = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then MessageBox.Show("编号不能重复或为空!", "提示") : e.Sender.Value = Nothing : e.Cancel = True
+        If count > 1 Or (count = 1 AndAlso (Tables("数据").Current Is Nothing OrElse e.Sender.Value <> Tables("数据").Current("编号"))) Or e.Sender.Value Is Nothing Then MessageBox.Show("编号不能重复或为空!", "提示") : e.Sender.Value = Nothing : e.Cancel = True
     End Sub
     Sub Click_dbc34e17(ByVal e As Foxtable.ControlEventArgs) '条件审核
         Dim J As Foxtable.Row = Tables("机构").Current

@@ -254,14 +254,13 @@ Partial Public Module UserCode
 
 
         If mDialog.ShowDialog = DialogResult.OK Then
-            Dim mImportRowCount As Integer
             Dim e2 As New Foxtable.Exporter
             e2.SourceTableName = "数据"
             e2.FilePath = GlobalProperties.ProjectPath & "Template\mdb.mdb"
             ' Doubling single quotes keeps the 编号 inside the string literal of the filter.
             e2.Filter = "[编号]= '" & Replace(str1, "'", "''") & "'" '下面为查询方案的条件
 
-            mImportRowCount = e2.Export() '这个变量用于导出总数统计
+            e2.Export()
 
             EncryptFunction.EncryptFile(GlobalProperties.ProjectPath & "Template\mdb.mdb", mDialog.FileName, "ENCRYPTION_KEY_PLACEHOLDER")
             ' Deletes the unencrypted intermediate file once the encrypted copy has been written.

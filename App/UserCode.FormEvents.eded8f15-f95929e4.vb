@@ -142,8 +142,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_efe579c7(ByVal e As Foxtable.ControlEventArgs)
-        Dim qq As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox5")
-        If qq.Value = Nothing Then
+        Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox5")
+        If tb.Value = Nothing Then
             MessageBox.Show("请输入查询条件!")
             Exit Sub
         End If
@@ -151,7 +151,7 @@ Partial Public Module UserCode
         With GlobalProperties.CurrentTable
             ' The search starts at the row after the selection, so each click moves on to the next
             ' matching 编号.
-            index = .Find(qq.Value, .RowSel + 1, "编号", False, False, True)
+            index = .Find(tb.Value, .RowSel + 1, "编号", False, False, True)
             If index > -1 Then
                 .Position = index
             Else
@@ -166,39 +166,39 @@ Partial Public Module UserCode
         ' A null value leaves the combo boxes as they are.
         If dr.IsNull("任职状态意见表") Then
         Else
-            Dim tb1 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox1")
-            Dim tb2 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox2")
-            Dim tb3 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox3")
-            Dim tb4 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox4")
-            Dim tb5 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox5")
-            Dim tb6 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox6")
-            Dim tb7 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox7")
-            Dim tb8 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox8")
-            Dim tb9 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox9")
-            Dim tb10 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox10")
-            Dim tb11 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox11")
-            Dim tb12 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox12")
-            Dim tb13 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox13")
-            Dim tb14 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox14")
-            Dim tb15 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox15")
+            Dim combo1 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox1")
+            Dim combo2 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox2")
+            Dim combo3 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox3")
+            Dim combo4 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox4")
+            Dim combo5 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox5")
+            Dim combo6 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox6")
+            Dim combo7 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox7")
+            Dim combo8 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox8")
+            Dim combo9 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox9")
+            Dim combo10 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox10")
+            Dim combo11 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox11")
+            Dim combo12 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox12")
+            Dim combo13 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox13")
+            Dim combo14 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox14")
+            Dim combo15 As Foxtable.WinForm.ComboBox = GlobalProperties.Forms("任职状态意见表").Controls("ComboBox15")
 
             ' The stored value must hold at least 15 characters, one per combo box in order.
             ' Substring throws on a shorter string.
-            tb1.Value = myvalue.Substring(0, 1)
-            tb2.Value = myvalue.Substring(1, 1)
-            tb3.Value = myvalue.Substring(2, 1)
-            tb4.Value = myvalue.Substring(3, 1)
-            tb5.Value = myvalue.Substring(4, 1)
-            tb6.Value = myvalue.Substring(5, 1)
-            tb7.Value = myvalue.Substring(6, 1)
-            tb8.Value = myvalue.Substring(7, 1)
-            tb9.Value = myvalue.Substring(8, 1)
-            tb10.Value = myvalue.Substring(9, 1)
-            tb11.Value = myvalue.Substring(10, 1)
-            tb12.Value = myvalue.Substring(11, 1)
-            tb13.Value = myvalue.Substring(12, 1)
-            tb14.Value = myvalue.Substring(13, 1)
-            tb15.Value = myvalue.Substring(14, 1)
+            combo1.Value = myvalue.Substring(0, 1)
+            combo2.Value = myvalue.Substring(1, 1)
+            combo3.Value = myvalue.Substring(2, 1)
+            combo4.Value = myvalue.Substring(3, 1)
+            combo5.Value = myvalue.Substring(4, 1)
+            combo6.Value = myvalue.Substring(5, 1)
+            combo7.Value = myvalue.Substring(6, 1)
+            combo8.Value = myvalue.Substring(7, 1)
+            combo9.Value = myvalue.Substring(8, 1)
+            combo10.Value = myvalue.Substring(9, 1)
+            combo11.Value = myvalue.Substring(10, 1)
+            combo12.Value = myvalue.Substring(11, 1)
+            combo13.Value = myvalue.Substring(12, 1)
+            combo14.Value = myvalue.Substring(13, 1)
+            combo15.Value = myvalue.Substring(14, 1)
 
         End If
     End Sub
@@ -283,14 +283,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_f4e8071a(ByVal e As Foxtable.ControlEventArgs)
-        Dim qq As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox18")
-        If qq.Value = Nothing Then
+        Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox18")
+        If tb.Value = Nothing Then
             MessageBox.Show("请输入查询条件!")
             Exit Sub
         End If
         Dim index As Integer
         With GlobalProperties.CurrentTable
-            index = .Find(qq.Value, .RowSel + 1, "编号", False, False, True)
+            index = .Find(tb.Value, .RowSel + 1, "编号", False, False, True)
             If index > -1 Then
                 .Position = index
             Else
@@ -311,8 +311,8 @@ Partial Public Module UserCode
             MessageBox.Show("编号不能为空!", "提示")
             Exit Sub
         End If
-        Dim qq As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox8")
-        If qq.Value = Nothing Then
+        Dim tb As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox8")
+        If tb.Value = Nothing Then
             MessageBox.Show("请输入查询条件!")
             Exit Sub
         End If
@@ -320,7 +320,7 @@ Partial Public Module UserCode
         Dim index As Integer
         With GlobalProperties.CurrentTable
             ' The search starts after the selected row, as in the 编号 search.
-            index = .Find(qq.Value, .RowSel + 1, "申请单位", False, False, True)
+            index = .Find(tb.Value, .RowSel + 1, "申请单位", False, False, True)
             If index > -1 Then
                 .Position = index
             Else

@@ -150,9 +150,9 @@ Partial Public Module UserCode
                     End If
                     Return
                 End If
-                Dim reStr As DialogResult
-                reStr = MessageBox.Show("编号为:" & st_code("编号") & "的数据已存在,是否覆盖原数据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.question)
-                If reStr = Windows.Forms.DialogResult.yes Then
+                Dim result As DialogResult
+                result = MessageBox.Show("编号为:" & st_code("编号") & "的数据已存在,是否覆盖原数据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.question)
+                If result = Windows.Forms.DialogResult.yes Then
                     '删除已存在的数据
                     DataTables("机构").DeleteFor("[编号]='" & codeStr & "'")
                     '导入新数据
@@ -224,13 +224,13 @@ Partial Public Module UserCode
         Pr.Start()
     End Sub
     Public Sub Click_ad6c5feb(ByVal e As Foxtable.RibbonButtonEventArgs)
-        Dim logonStr As DialogResult
-        logonStr = MessageBox.Show("系统初始化将清除现有数据,请谨慎操作,建议备份数据后再执行此操作,是否继续?", "系统初始化", MessageBoxButtons.YesNo, MessageBoxIcon.question)
-        If logonStr = Windows.Forms.DialogResult.No Then
+        Dim result As DialogResult
+        result = MessageBox.Show("系统初始化将清除现有数据,请谨慎操作,建议备份数据后再执行此操作,是否继续?", "系统初始化", MessageBoxButtons.YesNo, MessageBoxIcon.question)
+        If result = Windows.Forms.DialogResult.No Then
             Return
         End If
-        logonStr = MessageBox.Show("系统初始化将清除现有数据,请谨慎操作,请再次确认?", "再次确认", MessageBoxButtons.YesNo, MessageBoxIcon.question)
-        If logonStr = Windows.Forms.DialogResult.Yes Then
+        result = MessageBox.Show("系统初始化将清除现有数据,请谨慎操作,请再次确认?", "再次确认", MessageBoxButtons.YesNo, MessageBoxIcon.question)
+        If result = Windows.Forms.DialogResult.Yes Then
             DataTables("机构").DataRows.Clear(True)
             DataTables("数据").DataRows.Clear(True)
             DataTables("机构库").DataRows.Clear(True)
@@ -330,9 +330,9 @@ Partial Public Module UserCode
                     End If
                     Return
                 End If
-                Dim reStr As DialogResult
-                reStr = MessageBox.Show("编号为:" & st_code("编号") & "的数据已存在,是否覆盖原数据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.question)
-                If reStr = Windows.Forms.DialogResult.yes Then
+                Dim result As DialogResult
+                result = MessageBox.Show("编号为:" & st_code("编号") & "的数据已存在,是否覆盖原数据?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.question)
+                If result = Windows.Forms.DialogResult.yes Then
                     '删除已存在的数据
                     DataTables("数据").DeleteFor("[编号]='" & codeStr & "'")
                     '导入新数据

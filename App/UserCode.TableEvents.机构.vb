@@ -80,9 +80,9 @@ Partial Public Module UserCode
         '=规定前面编号 
         Dim bianhao As String
         Dim sqlstr, format_num As String
-        Dim Strsqlbh, Strsqltsh As SQLCommand
-        Dim Strbhshield, Strbhtime, Strdydw As String
-        Strbhshield = CStr(Tables("报表").Current("首字符"))
+        Dim cmd, checkCmd As SQLCommand
+        Dim Strbhprefix, Strbhtime, Strdydw As String
+        Strbhprefix = Tables("报表").Current("首字符")
 
         Dim dd As DateTime
         dd = DateTime.Today
@@ -95,22 +95,22 @@ Partial Public Module UserCode
         Strdydw = drs("机构编号")
 
         Dim NumBh As Integer '虚拟字段取得当年有多少数据记录
-        Strsqlbh = New SQLCommand
-        Strsqlbh.CommandText = "SELECT count(编号)+1 FROM {机构} WHERE 业务年度='" & e.DataRow("业务年度") & "'"
-        NumBh = Strsqlbh.ExecuteScalar()
+        cmd = New SQLCommand
+        cmd.CommandText = "SELECT count(编号)+1 FROM {机构} WHERE 业务年度='" & e.DataRow("业务年度") & "'"
+        NumBh = cmd.ExecuteScalar()
         format_num = Format(NumBh, "000")
         ' The number is prefix, institution code, two-digit year, then a zero-padded count. If 12
         ' rows this year already have a number, NumBh is 13 and the suffix is "013". Past 999 the
         ' suffix grows to four digits.
-        bianhao = Strbhshield & Strdydw & yearhou2 & format_num
+        bianhao = Strbhprefix & Strdydw & yearhou2 & format_num
 
 
         e.DataRow("编号") = bianhao
         Dim NumTB As String
-        Strsqltsh = New SQLCommand
+        checkCmd = New SQLCommand
         sqlstr = "SELECT count(编号) FROM {机构} WHERE 编号='" & Replace(bianhao, "'", "''") & "'"
-        Strsqltsh.CommandText = sqlstr
-        NumTB = Strsqltsh.ExecuteScalar()
+        checkCmd.CommandText = sqlstr
+        NumTB = checkCmd.ExecuteScalar()
 
         ' Count plus one can equal a number already in use when earlier numbers are missing. Then
         ' the row keeps a single space as its number.
